@@ -24,6 +24,7 @@ Module ModuleMain
     Friend gsCommonAppDataPath As String
 
     Friend gbExecStandalone As Boolean
+    Friend gbUpdateServer As Boolean
 
     Friend DialogTargetPath As New FormTargetPath
     Friend gclsHandleDao As New LpHandleDao.ClassHandleDao
@@ -469,10 +470,10 @@ Module ModuleMain
                             Call ModuleFunctionEtc.ResetSetEnvironStartDirectory()
 
                         Case "UpdateCover_114Ryokuken"
-                            Call ModuleFunctionEtc.UpdateCover_114Ryokuken()
+                            Call ModuleFunctionEtc.UpdateCover_114Meltero()
 
                         Case "UpdateCover_114Ryokuken2"
-                            Call ModuleFunctionEtc.UpdateCover_114Ryokuken2()
+                            Call ModuleFunctionEtc.UpdateCover_114Meltero2()
 
                     End Select
                 End If

@@ -146,9 +146,8 @@ ErrorHandler:
                 File.Delete(sCreatePath)
             End If
 
-            ' This creates the Windows Script Host shell object by CLSID and uses late binding.
-            Dim shellType As Type = Type.GetTypeFromCLSID(New Guid("72C24DD5-D70A-438B-8A42-98424B88AFB8"))
-            objShell = Activator.CreateInstance(shellType)
+            ' This creates the Windows Script Host shell object by its ProgId and uses late binding.
+            objShell = CreateObject("WScript.Shell")
             objLink = objShell.CreateShortcut(sCreatePath)
             With objLink
                 .TargetPath = sLinkPath
