@@ -47,10 +47,11 @@ Module ModuleHandleDatabase
     End Sub
 
     ''' <summary>
-    ''' The TABLE and TABLECOPY options "TABLE;table;key fields;condition" as ProcInstall splits them.
+    ''' The TABLE and TABLECOPY options "TABLE;table;key fields;target table" as ProcInstall splits
+    ''' them: the table is copied into the target table, or into the table of its own name.
     ''' </summary>
-    Friend Sub CopyTable2(ByVal dbSource As ClassHandleDatabase, ByVal dbTarget As ClassHandleDatabase, ByVal sTable As String, ByVal sKeyFields As String, ByVal sWhere As String)
-        CopyTable(dbSource, dbTarget, sTable, sWhere, sKeyFields)
+    Friend Sub CopyTable2(ByVal dbSource As ClassHandleDatabase, ByVal dbTarget As ClassHandleDatabase, ByVal sTable As String, ByVal sKeyFields As String, ByVal sTargetTable As String)
+        CopyTable(dbSource, dbTarget, sTable & If(ThatsNull(sTargetTable) = "", "", "," & sTargetTable), "", sKeyFields)
     End Sub
 
     ''' <summary>

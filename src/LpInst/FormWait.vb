@@ -19,6 +19,12 @@ Friend Class FormWait
 		If Err.Number Then Err.Clear()
 	End Sub
 	
+	Private Sub FormWait_VisibleChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Me.VisibleChanged
+		' Mono's ShowDialog disables every open form, this one too when it was shown before (Main
+		' shows it, hides it and shows it modally), so the form enables itself when it shows.
+		If Me.Visible Then Me.Enabled = True
+	End Sub
+	
 	Friend WriteOnly Property Message1() As String
 		Set(ByVal Value As String)
 			

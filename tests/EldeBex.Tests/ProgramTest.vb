@@ -77,15 +77,25 @@ Public MustInherit Class ProgramTest
     ''' window each time the program waits, once no message box is open.
     ''' </summary>
     Friend Function RunProgram(Optional ByVal dialogStep As Action(Of Form) = Nothing) As FormWait
+        Dim bBusy As Boolean = False
+        Dim dtDeadline As Date = Now.AddSeconds(30)
         Using tmr As New Timer With {.Interval = 50}
+            ' The step runs after the tick, so that a message box it opens is closed by later ticks.
+            ' Windows still open at the deadline are closed, so that a test fails instead of waiting.
             AddHandler tmr.Tick, Sub()
                                      Dim colForms As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList()
                                      Dim frmBox As Form = colForms.FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
-                                     If frmBox IsNot Nothing Then
+                                     If Now > dtDeadline Then
+                                         colForms.ForEach(Sub(f) f.Close())
+                                     ElseIf frmBox IsNot Nothing Then
                                          MessageTexts.Add(CStr(frmBox.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmBox)))
                                          frmBox.Close()
-                                     ElseIf dialogStep IsNot Nothing AndAlso colForms.Count > 0 Then
-                                         dialogStep(colForms.Last())
+                                     ElseIf dialogStep IsNot Nothing AndAlso colForms.Count > 0 AndAlso Not bBusy Then
+                                         bBusy = True
+                                         colForms.Last().BeginInvoke(Sub()
+                                                                         dialogStep(colForms.Last())
+                                                                         bBusy = False
+                                                                     End Sub)
                                      End If
                                  End Sub
             tmr.Start()

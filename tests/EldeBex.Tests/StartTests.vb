@@ -21,4 +21,70 @@ Public Class StartTests
         Assert.Equal("", frmWait.Message2)
         Assert.True(frmWait.ButtonOKEnabled)
     End Sub
+
+    <Fact>
+    Public Sub StartReadsTheIniFilesWithoutLandPlanXml()
+        Dim encSjis As Encoding = Encoding.GetEncoding(932)
+        WriteFile(Pkg("LpMain.dll"), "new")
+        WritePackage({"LpMain.dll,,"})
+        File.WriteAllText(Path.Combine(LandPlanDir, "LpML2000.ini"), $"[ML2026]{vbCrLf}InstPath=""{InstallDir}""{vbCrLf}", encSjis)
+        WriteFile(Inst("Update/UpdateDate.ini"), "")
+        File.WriteAllText(Inst("Update/UpdateDate.ini"), $"[ML2026]{vbCrLf}UpdateDay={Today:yyyy\/MM\/dd}{vbCrLf}", encSjis)
+
+        RunProgram()
+
+        Assert.Equal("new", File.ReadAllText(Inst("LpMain.dll")))
+        Assert.False(ModuleMain.gbExecStandalone)
+    End Sub
+
+    <Fact>
+    Public Sub FolderDialogStaysOpenWhenACheckFails()
+        File.Delete(Inst("LpML.exe"))
+        WriteFile(Pkg("LpMain.dll"), "new")
+        WritePackage({"LpMain.dll,,"}, sBootstrap:="<ChkExeName>1</ChkExeName>")
+        WriteLandPlanXml(Today.AddDays(-1))
+        Dim nStep As Integer = 0
+        Dim bStayedOpen As Boolean = False
+
+        RunProgram(Sub(frm)
+                       Dim frmPath As FormTargetPath = CType(frm, FormTargetPath)
+                       nStep += 1
+                       If nStep = 1 Then
+                           frmPath.TextDir.Text = InstallDir
+                           frmPath.ButtonOK.PerformClick()
+                       ElseIf nStep = 2 Then
+                           bStayedOpen = frmPath.Visible
+                           frmPath.ButtonCancel.PerformClick()
+                       End If
+                   End Sub)
+
+        Assert.Equal({"指定したフォルダには LandPlan ML がインストールされていません。" & vbCrLf & "再度インストール先を設定してください。"}, MessageTexts)
+        Assert.True(bStayedOpen)
+        Assert.False(File.Exists(Inst("LpMain.dll")))
+    End Sub
+
+    <Fact>
+    Public Sub FolderDialogOkRunsTheUpdateAndOkClosesTheResult()
+        WriteFile(Pkg("LpMain.dll"), "new")
+        WritePackage({"LpMain.dll,,"}, sBootstrap:="<DispDlgCaption>ML update</DispDlgCaption><DispPathCaption>Folder</DispPathCaption><ChkExeName>1</ChkExeName>")
+        WriteLandPlanXml(Today.AddDays(-1))
+        Dim sCaptions As String = ""
+        Dim sResult As String = ""
+
+        RunProgram(Sub(frm)
+                       If TypeOf frm Is FormTargetPath Then
+                           Dim frmPath As FormTargetPath = CType(frm, FormTargetPath)
+                           sCaptions = frmPath.Text & "|" & frmPath.fraPath.Text & "|" & frmPath.TextDir.Text
+                           frmPath.ButtonOK.PerformClick()
+                       Else
+                           sResult = FormControl(frm, "LabelMessage1").Text
+                           CType(FormControl(frm, "ButtonOK"), Button).PerformClick()
+                       End If
+                   End Sub)
+
+        Assert.Equal("ML update|Folder|" & InstallDir & "\", sCaptions)
+        Assert.Equal("アップデートが完了しました。", sResult)
+        Assert.Empty(MessageTexts)
+        Assert.Equal("new", File.ReadAllText(Inst("LpMain.dll")))
+    End Sub
 End Class
