@@ -9,11 +9,11 @@ Module ModuleProc
 
 #Region "パス"
     ''' <summary>
-    ''' Adds one trailing "\" to a path; an empty path stays empty.
+    ''' Adds a trailing "\" to a path that has none.
     ''' </summary>
     Friend Function AddYenMark(ByVal sPath As String) As String
         sPath = ThatsNull(sPath)
-        If sPath <> "" AndAlso Not sPath.EndsWith("\") Then sPath &= "\"
+        If Not sPath.EndsWith("\") Then sPath &= "\"
         Return sPath
     End Function
 
@@ -39,14 +39,14 @@ Module ModuleProc
     End Function
 
     ''' <summary>
-    ''' The Windows folder, with a trailing "\".
+    ''' The Windows folder; GetPathWindows gives it with a trailing "\".
     ''' </summary>
     Friend Function GetWindowsDir() As String
-        Return AddYenMark(Environment.GetFolderPath(Environment.SpecialFolder.Windows))
+        Return Environment.GetFolderPath(Environment.SpecialFolder.Windows)
     End Function
 
     Friend Function GetPathWindows() As String
-        Return GetWindowsDir()
+        Return AddYenMark(GetWindowsDir())
     End Function
 
     ''' <summary>

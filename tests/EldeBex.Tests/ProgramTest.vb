@@ -48,12 +48,12 @@ Public MustInherit Class ProgramTest
     End Sub
 
     ''' <summary>
-    ''' Writes the package's LpInst.xml: Bootstrap keys of an ML 2026 product, the BootstrapFiles
-    ''' rules and the Function entries.
+    ''' Writes the package's LpInst.xml: Bootstrap keys of an ML 2026 product (sBootstrap comes first,
+    ''' so its keys win), the BootstrapFiles rules and the Function entries.
     ''' </summary>
     Friend Shared Sub WritePackage(ByVal sRules() As String, Optional ByVal sFunctions() As String = Nothing, Optional ByVal sBootstrap As String = "")
-        Dim sb As New StringBuilder("<LpInst><Bootstrap><ExeYear>2026</ExeYear><InstModel>50</InstModel><ExeName>LpML.exe</ExeName>" &
-                                    "<ExeTitle>LandPlan ML</ExeTitle><ExeVersion>1.2.0</ExeVersion>" & sBootstrap & "</Bootstrap><BootstrapFiles>")
+        Dim sb As New StringBuilder("<LpInst><Bootstrap>" & sBootstrap & "<ExeYear>2026</ExeYear><InstModel>50</InstModel><ExeName>LpML.exe</ExeName>" &
+                                    "<ExeTitle>LandPlan ML</ExeTitle><ExeVersion>1.2.0</ExeVersion></Bootstrap><BootstrapFiles>")
         For i As Integer = 1 To sRules.Length
             sb.Append($"<File{i}>{SecurityElement.Escape(sRules(i - 1))}</File{i}>")
         Next
@@ -110,6 +110,28 @@ Public MustInherit Class ProgramTest
     Friend Function RunQuiet() As FormWait
         WriteLandPlanXml(Today)
         Return RunProgram()
+    End Function
+
+    ''' <summary>
+    ''' Starts the program with yesterday as the update day, presses OK in the folder dialog on the
+    ''' installed folder, then Cancel. True when the dialog was still open for Cancel.
+    ''' </summary>
+    Friend Function RunDialogOkThenCancel() As Boolean
+        WriteLandPlanXml(Today.AddDays(-1))
+        Dim nStep As Integer = 0
+        Dim bStayedOpen As Boolean = False
+        RunProgram(Sub(frm)
+                       Dim frmPath As FormTargetPath = CType(frm, FormTargetPath)
+                       nStep += 1
+                       If nStep = 1 Then
+                           frmPath.TextDir.Text = InstallDir
+                           frmPath.ButtonOK.PerformClick()
+                       Else
+                           bStayedOpen = frmPath.Visible
+                           frmPath.ButtonCancel.PerformClick()
+                       End If
+                   End Sub)
+        Return bStayedOpen
     End Function
 
     ''' <summary>

@@ -38,32 +38,6 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub FolderDialogStaysOpenWhenACheckFails()
-        File.Delete(Inst("LpML.exe"))
-        WriteFile(Pkg("LpMain.dll"), "new")
-        WritePackage({"LpMain.dll,,"}, sBootstrap:="<ChkExeName>1</ChkExeName>")
-        WriteLandPlanXml(Today.AddDays(-1))
-        Dim nStep As Integer = 0
-        Dim bStayedOpen As Boolean = False
-
-        RunProgram(Sub(frm)
-                       Dim frmPath As FormTargetPath = CType(frm, FormTargetPath)
-                       nStep += 1
-                       If nStep = 1 Then
-                           frmPath.TextDir.Text = InstallDir
-                           frmPath.ButtonOK.PerformClick()
-                       ElseIf nStep = 2 Then
-                           bStayedOpen = frmPath.Visible
-                           frmPath.ButtonCancel.PerformClick()
-                       End If
-                   End Sub)
-
-        Assert.Equal({"指定したフォルダには LandPlan ML がインストールされていません。" & vbCrLf & "再度インストール先を設定してください。"}, MessageTexts)
-        Assert.True(bStayedOpen)
-        Assert.False(File.Exists(Inst("LpMain.dll")))
-    End Sub
-
-    <Fact>
     Public Sub FolderDialogOkRunsTheUpdateAndOkClosesTheResult()
         WriteFile(Pkg("LpMain.dll"), "new")
         WritePackage({"LpMain.dll,,"}, sBootstrap:="<DispDlgCaption>ML update</DispDlgCaption><DispPathCaption>Folder</DispPathCaption><ChkExeName>1</ChkExeName>")

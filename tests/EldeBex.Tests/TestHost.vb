@@ -5,6 +5,6 @@ Module TestHost
     Function Main() As Integer
         Dim sDir As String = AppDomain.CurrentDomain.BaseDirectory
         Return AppDomain.CurrentDomain.ExecuteAssembly(sDir & "xunit.console.exe",
-            {sDir & "EldeBex.Tests.exe", "-noshadow", "-noappdomain", "-parallel", "none"}.Concat(Split(Environ("XARGS"), " ").Where(Function(s) s <> "")).ToArray())
+            {sDir & "EldeBex.Tests.exe", "-noshadow", "-noappdomain", "-parallel", "none"})
     End Function
 End Module
