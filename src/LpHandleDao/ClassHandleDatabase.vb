@@ -33,7 +33,7 @@ Friend Class ClassHandleDatabase
     ''' <summary>
     ''' Closes and releases the connection; the argument is taken as the callers give it.
     ''' </summary>
-    Friend Sub ConnectionClose(Optional ByVal sPassword As String = "")
+    Friend Sub ConnectionClose(Optional ByVal sArgument As String = "")
         If mcnnDb IsNot Nothing Then mcnnDb.Dispose()
         mcnnDb = Nothing
     End Sub

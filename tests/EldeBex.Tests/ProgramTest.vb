@@ -29,8 +29,8 @@ Public MustInherit Class ProgramTest
 
     Public Sub Dispose() Implements IDisposable.Dispose
         File.Delete(Path.Combine(AppDir, "_Test"))
-        For Each sFile As String In Directory.GetFiles(LandPlanDir, "LpML2000.*")
-            File.Delete(sFile)
+        For Each sFile As String In {"LpML2000.xml", "LpML2000.ini", "LandPlan.Ini"}
+            File.Delete(Path.Combine(LandPlanDir, sFile))
         Next
     End Sub
 
@@ -78,15 +78,20 @@ Public MustInherit Class ProgramTest
     ''' </summary>
     Friend Function RunProgram(Optional ByVal dialogStep As Action(Of Form) = Nothing) As FormWait
         Dim bBusy As Boolean = False
+        Dim bTimedOut As Boolean = False
         Dim dtDeadline As Date = Now.AddSeconds(30)
         Using tmr As New Timer With {.Interval = 50}
             ' The step runs after the tick, so that a message box it opens is closed by later ticks.
-            ' Windows still open at the deadline are closed, so that a test fails instead of waiting.
+            ' Windows still open at the deadline are closed, and the test fails instead of waiting.
             AddHandler tmr.Tick, Sub()
                                      Dim colForms As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList()
                                      Dim frmBox As Form = colForms.FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
                                      If Now > dtDeadline Then
-                                         colForms.ForEach(Sub(f) f.Close())
+                                         bTimedOut = True
+                                         colForms.ForEach(Sub(f)
+                                                              f.Enabled = True
+                                                              f.Close()
+                                                          End Sub)
                                      ElseIf frmBox IsNot Nothing Then
                                          MessageTexts.Add(CStr(frmBox.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmBox)))
                                          frmBox.Close()
@@ -101,6 +106,7 @@ Public MustInherit Class ProgramTest
             tmr.Start()
             ModuleMain.Main()
         End Using
+        Assert.False(bTimedOut, "The program's windows were still open after 30 seconds.")
         Return ModuleMain.DialogWait
     End Function
 

@@ -22,12 +22,15 @@ Public Class StartTests
         Assert.True(frmWait.ButtonOKEnabled)
     End Sub
 
-    <Fact>
-    Public Sub StartReadsTheIniFilesWithoutLandPlanXml()
+    <Theory>
+    <InlineData("LandPlan.Ini")>
+    <InlineData("LpML2000.ini")>
+    Public Sub StartReadsTheIniFilesWithoutLandPlanXml(ByVal sIniName As String)
         Dim encSjis As Encoding = Encoding.GetEncoding(932)
         WriteFile(Pkg("LpMain.dll"), "new")
         WritePackage({"LpMain.dll,,"})
-        File.WriteAllText(Path.Combine(LandPlanDir, "LpML2000.ini"), $"[ML2026]{vbCrLf}InstPath=""{InstallDir}""{vbCrLf}", encSjis)
+        Dim sIni As String = If(sIniName = "LandPlan.Ini", $"EXEVERSION,""2026.1.0""{vbCrLf}EXEPATH,""{InstallDir}""", $"[ML2026]{vbCrLf}InstPath=""{InstallDir}""")
+        File.WriteAllText(Path.Combine(LandPlanDir, sIniName), sIni & vbCrLf, encSjis)
         WriteFile(Inst("Update/UpdateDate.ini"), "")
         File.WriteAllText(Inst("Update/UpdateDate.ini"), $"[ML2026]{vbCrLf}UpdateDay={Today:yyyy\/MM\/dd}{vbCrLf}", encSjis)
 
