@@ -1,7 +1,7 @@
 ' Stand-in for the Jet database engine (Provider=Microsoft.Jet.OLEDB.4.0), which this machine
-' lacks. EldeBex.exe.config registers JetProviderFactory under the name System.Data.OleDb. Each
-' .mdb is an SQLite file opened through Mono.Data.Sqlite, and the Jet SQL of the program's own
-' statements is turned into SQLite SQL.
+' lacks. EldeBex.exe.config registers JetProviderFactory as a DbProviderFactories provider and
+' names it in the program's JetProviderName setting. Each .mdb is an SQLite file opened through
+' Mono.Data.Sqlite, and the Jet SQL of the program's own statements is turned into SQLite SQL.
 Imports System.Data.Common
 Imports System.IO
 Imports System.Text.RegularExpressions
