@@ -3147,7 +3147,7 @@ NEXT_isd:
                     dbTarget.ConnectionPath = sTargetDir : dbTarget.ConnectionOpen("")
 
                     '-- 経費テーブルの修正
-                    CopyTable(dbSource, dbTarget, "Expenses", , "Big,Mdl")
+                    CopyTable(dbSource, dbTarget, "Expenses", , "Big,Mdl,Sml")
                     CopyTable(dbSource, dbTarget, "ExpOption", , "Big,Mdl")
                     LetDBVersionComment(dbTarget, ",メンテナンスR0304B", True)
                     If File.Exists(gsTargetPath & "LpSijyouHolidayHosei.xml") Then File.Delete(gsTargetPath & "LpSijyouHolidayHosei.xml")
