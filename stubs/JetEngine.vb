@@ -207,7 +207,8 @@ Public Class JetCommand
     ''' <summary>
     ''' Jet SQL to SQLite SQL: IsNull() and Left() become the functions below (Int() and Val()
     ''' keep their names), and "UPDATE a INNER JOIN b ON c SET a.x=... [WHERE w]" becomes
-    ''' "UPDATE a SET x=... FROM b WHERE (c) [AND (w)]". Text in quotes is left as it is.
+    ''' "UPDATE a SET x=... FROM b WHERE (c) [AND (w)]". A column compared (<, >, <=, >=) with a
+    ''' number is taken as a number, as Jet takes a text column. Text in quotes is left as it is.
     ''' </summary>
     Friend Shared Function ToSqlite(ByVal sSql As String) As String
         Dim colLiterals As New List(Of String)
@@ -217,6 +218,7 @@ Public Class JetCommand
                                         End Function)
         sSql = Regex.Replace(sSql, "\bIsNull\s*\(", "JETISNULL(", RegexOptions.IgnoreCase)
         sSql = Regex.Replace(sSql, "\bLeft\s*\(", "JETLEFT(", RegexOptions.IgnoreCase)
+        sSql = Regex.Replace(sSql, "(?<![\w\].])((?:\[[^\]]+\]|\w+)(?:\.(?:\[[^\]]+\]|\w+))*)\s*(<=|>=|<(?!>)|>)(?=\s*-?\d)", "CAST($1 AS NUMERIC)$2")
 
         Dim mJoin As Match = mrxUpdateJoin.Match(sSql)
         If mJoin.Success Then

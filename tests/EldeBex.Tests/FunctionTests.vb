@@ -79,6 +79,24 @@ Public Class FunctionTests
     End Sub
 
     <Fact>
+    Public Sub ExpMaintenanceR0304BReplacesExpensesByBigMdlSml()
+        Dim sTarget As String = Inst("File/2020年度/LpExp.mdb")
+        Const CREATE_EXPENSES As String = "CREATE TABLE Expenses (Big INTEGER, Mdl INTEGER, Sml INTEGER, Name TEXT)"
+        MakeDb(sTarget, CREATE_EXPENSES, "INSERT INTO Expenses VALUES (1,1,1,'old11')", "INSERT INTO Expenses VALUES (1,1,2,'old12')",
+               "INSERT INTO Expenses VALUES (1,2,1,'kept')", CREATE_VERSION, "INSERT INTO Version VALUES ('2020,1,0',',メンテナンスR0304')")
+        MakeDb(Pkg("LpExp2020R0304B.mdb"), CREATE_EXPENSES, "INSERT INTO Expenses VALUES (1,1,1,'new11')", "INSERT INTO Expenses VALUES (1,1,2,'new12')",
+               "INSERT INTO Expenses VALUES (3,1,1,'added')")
+        WriteFile(Pkg("LpSijyouHolidayHosei.xml"), "<Hosei/>")
+
+        Dim sRows As String = RunTwice("Update2020ExpR0304B", sTarget, "UPDATE Expenses SET Name='edited' WHERE Big=1 AND Mdl=1 AND Sml=1",
+                                       "SELECT * FROM Expenses ORDER BY Big, Mdl, Sml")
+
+        Assert.Equal("1|1|1|edited;1|1|2|new12;1|2|1|kept;3|1|1|added", sRows)
+        Assert.Equal(",メンテナンスR0304,メンテナンスR0304B", Query(sTarget, "SELECT Comment FROM Version"))
+        Assert.Equal("<Hosei/>", File.ReadAllText(Inst("LpSijyouHolidayHosei.xml")))
+    End Sub
+
+    <Fact>
     Public Sub SetUpdateReplacesSettingsByTypeAndName()
         Dim sTarget As String = Inst("File/LpSet.mdb")
         MakeDb(sTarget, "CREATE TABLE Setting (Type INTEGER, Name TEXT, StrValue TEXT)", "INSERT INTO Setting VALUES (1,'A','old')",
@@ -120,6 +138,21 @@ Public Class FunctionTests
         Assert.Equal("山の日;08/11;;No;Yes;Yes", sRows)
         Assert.Equal("231|edited;240|" & OLD_MAP.Trim("'"c), Query(sTarget, "SELECT * FROM SetWord ORDER BY ID"))
         Assert.Equal("2015,1,1", Query(sTarget, "SELECT Version FROM Version"))
+    End Sub
+
+    <Fact>
+    Public Sub GardenRecodeUpdateClearsOnlyTextCodesFrom1000To9999()
+        Const ROWS As String = "('A','1500'), ('B','500'), ('C','10000'), ('','2000')"
+        MakeDb(Inst("File/LpUke.mdb"), "CREATE TABLE Uke (UkeCode TEXT, MitumoriLandFile BIT)", "INSERT INTO Uke VALUES ('1',0)",
+               "CREATE TABLE Ukes (UkeCode INTEGER, NowCode TEXT, Recode TEXT)", "INSERT INTO Ukes (NowCode, Recode) VALUES " & ROWS, "UPDATE Ukes SET UkeCode=1")
+        MakeDb(Inst("File/LpFile.mdb"), "CREATE TABLE Nou (NouCode INTEGER, UkeCode TEXT)", "INSERT INTO Nou VALUES (10,'1')",
+               "CREATE TABLE Nou_s (NouCode INTEGER, NowCode TEXT, Recode TEXT)", "INSERT INTO Nou_s (NowCode, Recode) VALUES " & ROWS, "UPDATE Nou_s SET NouCode=10")
+        WritePackage({}, {"UpdateGarden3MitDeleteRecodeH3004,AFTER,"})
+
+        RunQuiet()
+
+        Assert.Equal("|2000;A|;B|500;C|10000", Query(Inst("File/LpUke.mdb"), "SELECT NowCode, Recode FROM Ukes ORDER BY NowCode"))
+        Assert.Equal("|2000;A|;B|500;C|10000", Query(Inst("File/LpFile.mdb"), "SELECT NowCode, Recode FROM Nou_s ORDER BY NowCode"))
     End Sub
 
     <Fact>
