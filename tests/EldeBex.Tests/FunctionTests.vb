@@ -8,6 +8,7 @@ Public Class FunctionTests
     Inherits ProgramTest
 
     Private Const CREATE_VERSION As String = "CREATE TABLE Version (Version TEXT, Comment TEXT)"
+    Private Const CREATE_EXPENSES As String = "CREATE TABLE Expenses (Big INTEGER, Mdl INTEGER, Sml INTEGER, Name TEXT)"
     Private Const CREATE_CRI As String = "CREATE TABLE Cri (Code TEXT, cName TEXT, cStand TEXT, cUnit TEXT, [Index] INTEGER, Price1 INTEGER, Price2 INTEGER, " &
                                          "Price3 INTEGER, Price4 INTEGER, Price5 INTEGER, Price6 INTEGER, Price7 INTEGER, Price8 INTEGER, Price9 INTEGER, Price10 INTEGER)"
 
@@ -64,10 +65,10 @@ Public Class FunctionTests
     <Fact>
     Public Sub ExpUpdateReplacesExpensesByKey()
         Dim sTarget As String = Inst("File/平成30年度/LpExp.mdb")
-        MakeDb(sTarget, "CREATE TABLE Expenses (Big INTEGER, Mdl INTEGER, Sml INTEGER, Name TEXT)", "INSERT INTO Expenses VALUES (4,1,1,'gone')",
+        MakeDb(sTarget, CREATE_EXPENSES, "INSERT INTO Expenses VALUES (4,1,1,'gone')",
                "INSERT INTO Expenses VALUES (1,1,1,'old')", "INSERT INTO Expenses VALUES (1,1,2,'kept')",
                "CREATE TABLE ExpOption (Big INTEGER, Mdl INTEGER, Opt TEXT)", CREATE_VERSION, "INSERT INTO Version VALUES ('2018,1,1','')")
-        MakeDb(Pkg("LpExp201811.mdb"), "CREATE TABLE Expenses (Big INTEGER, Mdl INTEGER, Sml INTEGER, Name TEXT)", "INSERT INTO Expenses VALUES (1,1,1,'new')",
+        MakeDb(Pkg("LpExp201811.mdb"), CREATE_EXPENSES, "INSERT INTO Expenses VALUES (1,1,1,'new')",
                "INSERT INTO Expenses VALUES (2,1,1,'added')", "CREATE TABLE ExpOption (Big INTEGER, Mdl INTEGER, Opt TEXT)", "INSERT INTO ExpOption VALUES (1,1,'opt')")
 
         Dim sRows As String = RunTwice("Update2018ExpH3011", sTarget, "UPDATE Expenses SET Name='edited' WHERE Big=1 AND Mdl=1 AND Sml=1",
@@ -81,7 +82,6 @@ Public Class FunctionTests
     <Fact>
     Public Sub ExpMaintenanceR0304BReplacesExpensesByBigMdlSml()
         Dim sTarget As String = Inst("File/2020年度/LpExp.mdb")
-        Const CREATE_EXPENSES As String = "CREATE TABLE Expenses (Big INTEGER, Mdl INTEGER, Sml INTEGER, Name TEXT)"
         MakeDb(sTarget, CREATE_EXPENSES, "INSERT INTO Expenses VALUES (1,1,1,'old11')", "INSERT INTO Expenses VALUES (1,1,2,'old12')",
                "INSERT INTO Expenses VALUES (1,2,1,'kept')", CREATE_VERSION, "INSERT INTO Version VALUES ('2020,1,0',',メンテナンスR0304')")
         MakeDb(Pkg("LpExp2020R0304B.mdb"), CREATE_EXPENSES, "INSERT INTO Expenses VALUES (1,1,1,'new11')", "INSERT INTO Expenses VALUES (1,1,2,'new12')",
