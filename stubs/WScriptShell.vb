@@ -15,6 +15,7 @@ Public Class WshShortcut
     Private ReadOnly msPath As String
 
     Public Property TargetPath As String = ""
+    Public Property Arguments As String = ""
     Public Property IconLocation As String = ""
     Public Property Description As String = ""
     Public Property WorkingDirectory As String = ""
@@ -24,7 +25,8 @@ Public Class WshShortcut
     End Sub
 
     Public Sub Save()
-        File.WriteAllLines(msPath, {"TargetPath=" & TargetPath, "IconLocation=" & IconLocation,
-                                    "Description=" & Description, "WorkingDirectory=" & WorkingDirectory})
+        File.WriteAllLines(msPath, {"TargetPath=" & TargetPath, "Arguments=" & Arguments,
+                                    "IconLocation=" & IconLocation, "Description=" & Description,
+                                    "WorkingDirectory=" & WorkingDirectory})
     End Sub
 End Class

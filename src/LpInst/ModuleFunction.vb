@@ -494,7 +494,7 @@ Module ModuleFunction
 
                 '-- 単価元コピー（単価元データベース）
                 sTargetSource = gsAppPath & "LpCri201811.mdb"
-                If Not File.Exists(sTargetSource) Then Exit Sub
+                If Not File.Exists(sTargetSource) Then dbTarget.ConnectionClose("") : dbTarget.ConnectionDispose() : Exit Sub
 
                 dbSource.ConnectionPath = sTargetSource : dbSource.ConnectionOpen("")
 
@@ -1281,7 +1281,7 @@ NEXT_isd:
         dbSource.ConnectionPath = sTargetSource : dbSource.ConnectionOpen("")
 
         sTargetSource = gsAppPath & "LpVal2019R0108_Hiroshima.mdb"
-        If Not File.Exists(sTargetSource) Then Exit Sub
+        If Not File.Exists(sTargetSource) Then dbSource.ConnectionClose("") : dbSource.ConnectionDispose() : Exit Sub
         dbSourceHi.ConnectionPath = sTargetSource : dbSourceHi.ConnectionOpen("")
 
         Dim sDirectory() = Directory.GetDirectories(gsTargetPath & "File\")
@@ -1566,7 +1566,8 @@ NEXT_isd:
                 End If
             Next i
             ExecuteFile(gsTargetPath & "LpHikitugi.exe", sTemp & " NoMessage", True, ProcessWindowStyle.Hidden)
-            FileCopy(gsAppPath & sIniName, gsTargetPath & sIniName)
+            ' The marker is written only when every step went through, so a failed update runs again.
+            If Err.Number = 0 Then FileCopy(gsAppPath & sIniName, gsTargetPath & sIniName)
         Else
             MsgBox("すでに2019年10月版で更新されています。", MsgBoxStyle.OkOnly, "確認メッセージ")
         End If
@@ -2488,7 +2489,8 @@ NEXT_isd:
                 End If
             Next i
             ExecuteFile(gsTargetPath & "LpHikitugi.exe", sTemp & " NoMessage", True, ProcessWindowStyle.Hidden)
-            FileCopy(gsAppPath & sIniName, gsTargetPath & sIniName)
+            ' The marker is written only when every step went through, so a failed update runs again.
+            If Err.Number = 0 Then FileCopy(gsAppPath & sIniName, gsTargetPath & sIniName)
         Else
             MsgBox("すでに2020年10月版は適用されています。", MsgBoxStyle.OkOnly, "確認メッセージ")
         End If

@@ -56,10 +56,10 @@ Module ModuleFunctionG
 			' 最後にDBバージョンを記録表示する.
 			LetDBVersionString(dbTarget, "2015,1,1")
 
-			dbTarget.ConnectionClose()
-			dbTarget.ConnectionDispose()
-
 		End If
+
+		dbTarget.ConnectionClose()
+		dbTarget.ConnectionDispose()
 
 		If Err.Number <> 0 Then
 			Err.Clear()

@@ -261,8 +261,7 @@ Module ModuleMain
 
                 Case 300 To 399
                     sIniName = "LpCL2000.ini"
-                    ' The CL section name has a space before the year, unlike ML.
-                    sSection = "CL " & CStr(gnYear)
+                    sSection = "CL" & CStr(gnYear)
 
                 Case 400 To 499
                     sIniName = "LpGA2000.ini"
@@ -860,9 +859,9 @@ Module ModuleMain
 
                 CopyTable2(clsDbS, clsDbD, sOptions(1), sOptions(2), sOptions(3))
 
-                ' The version is written only when the flag part is TRUE, as "major,minor,build",
-                ' e.g. "5,2,0".
-                If bVersionIsString Then
+                ' The version is written only when the flag part is TRUE and the copy went through,
+                ' as "major,minor,build", e.g. "5,2,0".
+                If bVersionIsString And Err.Number = 0 Then
                     LetDBVersionString(clsDbD, nMajorVer & "," & nMinorVer & "," & nBuildVer, "")
                 End If
 
@@ -877,8 +876,11 @@ Module ModuleMain
         clsDbS.ConnectionDispose()
 
 
+        ' A failure is handed on to ProcInstall, which lists it with the entry.
         If Err.Number <> 0 Then
-            Err.Clear()
+            Dim exErr As Exception = Err.GetException()
+            On Error GoTo 0
+            Throw exErr
         End If
 
     End Sub

@@ -263,7 +263,7 @@ Module ModuleMain
                     sIniSection = "GL2000"
                 Case 300 To 399
                     sIniFileName = "LpCL2000.ini"
-                    sIniSection = "CL " & gnYear
+                    sIniSection = "CL" & gnYear
                 Case 400 To 499
                     sIniFileName = "LpGA2000.ini"
                     ' The GA section is chosen by sub-range: 400 to 409 give GA2000, 410 to 414
@@ -430,11 +430,10 @@ Module ModuleMain
     End Sub
 
     ''' <summary>
-    ''' Has no error handler of its own. An exception inside a migration goes to the caller's Resume
-    ''' Next, which continues after the call, so the remaining Function entries of that pass are
-    ''' skipped.
+    ''' A failing migration adds its name and error to sErr, and the next Function entry runs.
     ''' </summary>
     Private Sub ProcUpdateFunctionAfter(ByRef sErr As String)
+        On Error Resume Next
         For nLoop As Integer = 1 To 100
             ' Format is name,phase,message[,argument], read from Function1 to Function100 in
             ' number order.
@@ -714,6 +713,7 @@ Module ModuleMain
                             UpdateCover156MitetixUndo()
 
                     End Select
+                    If Err.Number <> 0 Then sErr = sErr & sVal(0) & vbCrLf & "エラー番号=" & Err.Number & vbCrLf & "エラー内容=" & Err.Description & vbCrLf & vbCrLf : Err.Clear()
                 End If
             End If
         Next
@@ -1011,7 +1011,7 @@ Module ModuleMain
                     clsTarget.ConnectionPath = sTargetPath
                     clsTarget.ConnectionOpen("")
                     CopyTable2(clsSource, clsTarget, sOptions(1), sOptions(2), sOptions(3))
-                    If bTargetVersionUpdate Then
+                    If bTargetVersionUpdate And Err.Number = 0 Then
                         ' The version is stored as "major,mid,minor", for example "3,1,0".
                         LetDBVersionString(clsTarget, nSourceMaj & "," & nSourceMid & "," & nSourceMin, "")
                     End If
@@ -1026,8 +1026,11 @@ Module ModuleMain
 
         End If
 
+        ' A failure is handed on to ProcInstall, which lists it with the entry.
         If Err.Number <> 0 Then
-            Err.Clear()
+            Dim exErr As Exception = Err.GetException()
+            On Error GoTo 0
+            Throw exErr
         End If
     End Sub
 
@@ -1081,8 +1084,11 @@ Module ModuleMain
 
         End If
 
+        ' A failure is handed on to ProcInstall, which lists it with the entry.
         If Err.Number <> 0 Then
-            Err.Clear()
+            Dim exErr As Exception = Err.GetException()
+            On Error GoTo 0
+            Throw exErr
         End If
 
     End Sub

@@ -110,6 +110,8 @@ Friend Class FormTargetPath
                             MsgBox("指定したフォルダの " & sExeTitle & " はバージョンが違います。" & vbCrLf & _
                                 "再度インストール先を設定して下さい。" & vbCrLf & vbCrLf & sSetName, MsgBoxStyle.Critical, gsAppTitle)
                             CheckInputErr = True
+                            uLpSetDat.ConnectionClose("")
+                            uLpSetDat.ConnectionDispose()
                             Exit Function
                         End If
                         uLpSetDat.ConnectionClose("")

@@ -207,11 +207,9 @@ Module ModuleMain
 							Dim sServerUpdateStatus As String
 
 							sServerUpdateStatus = GetXmlSettingStr(gsTargetPath & "LandSetting.xml", "Other", "ServerUpdateStatus")
-							' gsToday is stamped to the minute, so a stored answer only matches
-							' here if it was written in the current minute. A Y or N left by an
-							' earlier run skips the prompt, and then the check below fails, so the
-							' server is not updated either.
-							If sServerUpdateStatus = "" OrElse sServerUpdateStatus.StartsWith(gsToday) Then
+							' gsToday is stamped to the minute, so a stored answer is reused only
+							' within the minute it was given; a later run asks again.
+							If sServerUpdateStatus = "" OrElse Not sServerUpdateStatus.StartsWith(gsToday) Then
 								If MsgBox("サーバーに新しいプログラムがインストールされていません。" & vbCrLf & "アップデートを行いますか？" & vbCrLf & vbCrLf & _
 										  "サーバーのバージョン： " & sServerEXE & "  Ver." & sServerEXEVersion, vbYesNo, gsAppTitle) = vbYes Then
 									sServerUpdateStatus = gsToday & "Y"
@@ -312,7 +310,7 @@ Module ModuleMain
 					strSectionName = "GL2000"
 				Case 300 To 399
 					strMLDataTmp = "LpCL2000.ini"
-					strSectionName = "CL " & gnYear
+					strSectionName = "CL" & gnYear
 				Case 400 To 499
 					strMLDataTmp = "LpGA2000.ini"
 					Select Case glInstModel
@@ -441,6 +439,8 @@ Module ModuleMain
 		Dim sIniRowT As String
 		Dim sIniRow() As String
 		' ----------------------------------------------------------------
+		' A failing routine adds its name and error to sErr, and the next Function entry runs.
+		On Error Resume Next
 		For P1 = 1 To 100
 			' Key
 			sIniRowT = GetXmlSettingStr(gsXmlPath, "Function", "Function" & P1.ToString)
@@ -657,6 +657,7 @@ Module ModuleMain
 						Case "UpdateCover_156MitetixUndo"
 							ModuleFunctionEtc.UpdateCover156MitetixUndo()
 					End Select
+					If Err.Number <> 0 Then sErr = sErr & sIniRow(0) & vbCrLf & "エラー番号=" & Err.Number & vbCrLf & "エラー内容=" & Err.Description & vbCrLf & vbCrLf : Err.Clear()
 				End If
 			End If
 		Next
@@ -993,7 +994,7 @@ Module ModuleMain
 					dbsTNew.ConnectionOpen("")
 					CopyTable2(dbsTOld, dbsTNew, sOptions(1), sOptions(2), sOptions(3))
 					' テーブルを更新したことによりVersionStringを更新する
-					If checkTekiyo Then
+					If checkTekiyo And Err.Number = 0 Then
 						LetDBVersionString(dbsTNew, MenCode & "," & NewVerMajor & "," & NewVerMinor, "")
 					End If
 				End If
@@ -1003,7 +1004,12 @@ Module ModuleMain
 			dbsTOld.ConnectionClose("")
 			dbsTOld.ConnectionDispose()
 
-			If Err.Number <> 0 Then Err.Clear()
+			' A failure is handed on to ProcInstall, which lists it with the entry.
+			If Err.Number <> 0 Then
+				Dim exErr As Exception = Err.GetException()
+				On Error GoTo 0
+				Throw exErr
+			End If
 		End If
 	End Sub
 
@@ -1050,7 +1056,12 @@ Module ModuleMain
 			FileCopy(sTmpDate, sDir & sFileName)
 		End If
 		' ----------------------------------------------------------------
-		If Err.Number <> 0 Then Err.Clear()
+		' A failure is handed on to ProcInstall, which lists it with the entry.
+		If Err.Number <> 0 Then
+			Dim exErr As Exception = Err.GetException()
+			On Error GoTo 0
+			Throw exErr
+		End If
 		' ----------------------------------------------------------------
 
 	End Sub

@@ -66,7 +66,7 @@ Namespace LpInst2025
                                 bPrivate = True
                                 sParent = FileInst(ii).sParent
 
-                                MakeShortCut(sCreatePath, sLinkName, sLinkPath)
+                                MakeShortCut(sCreatePath, sLinkName, sLinkPath, sLinkArguments)
                             End If
                         End If
 
@@ -132,7 +132,7 @@ ErrorHandler:
         '//  機能        : ショートカットを作る
         '//  返り値      : なし
         '*********************************************************************************
-        Private Sub MakeShortCut(ByVal sMakePath As String, ByVal sLinkName As String, ByVal sLinkPath As String)
+        Private Sub MakeShortCut(ByVal sMakePath As String, ByVal sLinkName As String, ByVal sLinkPath As String, Optional ByVal sLinkArguments As String = "")
             On Error Resume Next
 
             Dim objShell As Object
@@ -151,6 +151,7 @@ ErrorHandler:
             objLink = objShell.CreateShortcut(sCreatePath)
             With objLink
                 .TargetPath = sLinkPath
+                .Arguments = sLinkArguments
                 ' ",0" takes the first icon stored in the target file.
                 .IconLocation = sLinkPath & ",0"
                 .Description = sLinkName

@@ -52,6 +52,19 @@ Public Class DatabaseRuleTests
     End Sub
 
     <Fact>
+    Public Sub TableCopyVersionReportsAFailedCopyAndLeavesTheVersion()
+        MakeDb(Pkg("LPSOURCE.MDB"), "CREATE TABLE Other (ID INTEGER)")
+        MakeDb(Inst("File/LpSet.mdb"), CREATE_SETTING, "CREATE TABLE Version (Version TEXT, Comment TEXT)", "INSERT INTO Version VALUES ('2026,1,1','')")
+        WritePackage({"LpSet.mdb,File,TABLECOPYVERSION;Setting;Type,Name;|LPSOURCE.MDB|2026|1|2|TRUE"})
+
+        Dim frmWait As FormWait = RunQuiet()
+
+        Assert.Equal("アップデート時にエラーが発生しました。", FormControl(frmWait, "LabelMessage1").Text)
+        Assert.Contains("LpSet.mdb" & vbCrLf & "エラー番号=", frmWait.Message2)
+        Assert.Equal("2026,1,1", Query(Inst("File/LpSet.mdb"), "SELECT Version FROM Version"))
+    End Sub
+
+    <Fact>
     Public Sub TableCopyVersionWithoutAVersionAsksForItsArguments()
         WritePackage({"LpSet.mdb,File,TABLECOPYVERSION;Setting;Type;|LPSOURCE.MDB|0|1|2|TRUE"})
 

@@ -29,7 +29,7 @@ Public MustInherit Class ProgramTest
 
     Public Sub Dispose() Implements IDisposable.Dispose
         File.Delete(Path.Combine(AppDir, "_Test"))
-        For Each sFile As String In {"LpML2000.xml", "LpML2000.ini", "LandPlan.Ini"}
+        For Each sFile As String In {"LpML2000.xml", "LpML2000.ini", "LpCL2000.ini", "LandPlan.Ini"}
             File.Delete(Path.Combine(LandPlanDir, sFile))
         Next
     End Sub

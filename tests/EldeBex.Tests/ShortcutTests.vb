@@ -21,9 +21,9 @@ Public Class ShortcutTests
         Dim sDesktopLink As String = Path.Combine(msDesktop, "ML Desk.lnk")
         File.Delete(sDesktopLink)
         WriteFile(Inst("LpLink.ini"), String.Join(vbCrLf, {
-            "' a folder, a Start menu link (Saki 1), a link copied to the desktop too (Saki 3), a record of 10 fields",
+            "' a folder, a Start menu link with arguments (Saki 1), a link copied to the desktop too (Saki 3), a record of 10 fields",
             "ShellLink,1,0,0,EldeBexTest Links,,,,,,0",
-            $"ShellLink,2,0,0,EldeBexTest Links,ML Start,{sExe},,,,1",
+            $"ShellLink,2,0,0,EldeBexTest Links,ML Start,{sExe},/auto,,,1",
             $"ShellLink,2,0,0,EldeBexTest Links,ML Desk,{sExe},,,,3",
             $"ShellLink,2,0,0,EldeBexTest Links,ML Bad,{sExe},,,3"}))
         WritePackage({"LpLink.ini,,REPAIRSHORTCUT"})
@@ -31,6 +31,7 @@ Public Class ShortcutTests
         RunQuiet()
 
         Assert.Contains("TargetPath=" & sExe, File.ReadAllLines(msFolder & "/ML Start.lnk"))
+        Assert.Contains("Arguments=/auto", File.ReadAllLines(msFolder & "/ML Start.lnk"))
         Assert.True(File.Exists(msFolder & "/ML Desk.lnk"))
         Assert.True(File.Exists(sDesktopLink))
         Assert.False(File.Exists(Path.Combine(msDesktop, "ML Start.lnk")))

@@ -23,16 +23,17 @@ Public Class StartTests
     End Sub
 
     <Theory>
-    <InlineData("LandPlan.Ini")>
-    <InlineData("LpML2000.ini")>
-    Public Sub StartReadsTheIniFilesWithoutLandPlanXml(ByVal sIniName As String)
+    <InlineData("LandPlan.Ini", 50, "ML")>
+    <InlineData("LpML2000.ini", 50, "ML")>
+    <InlineData("LpCL2000.ini", 310, "CL")>
+    Public Sub StartReadsTheIniFilesWithoutLandPlanXml(ByVal sIniName As String, ByVal nModel As Integer, ByVal sType As String)
         Dim encSjis As Encoding = Encoding.GetEncoding(932)
         WriteFile(Pkg("LpMain.dll"), "new")
-        WritePackage({"LpMain.dll,,"})
-        Dim sIni As String = If(sIniName = "LandPlan.Ini", $"EXEVERSION,""2026.1.0""{vbCrLf}EXEPATH,""{InstallDir}""", $"[ML2026]{vbCrLf}InstPath=""{InstallDir}""")
+        WritePackage({"LpMain.dll,,"}, sBootstrap:=$"<InstModel>{nModel}</InstModel>")
+        Dim sIni As String = If(sIniName = "LandPlan.Ini", $"EXEVERSION,""2026.1.0""{vbCrLf}EXEPATH,""{InstallDir}""", $"[{sType}2026]{vbCrLf}InstPath=""{InstallDir}""")
         File.WriteAllText(Path.Combine(LandPlanDir, sIniName), sIni & vbCrLf, encSjis)
         WriteFile(Inst("Update/UpdateDate.ini"), "")
-        File.WriteAllText(Inst("Update/UpdateDate.ini"), $"[ML2026]{vbCrLf}UpdateDay={Today:yyyy\/MM\/dd}{vbCrLf}", encSjis)
+        File.WriteAllText(Inst("Update/UpdateDate.ini"), $"[{sType}2026]{vbCrLf}UpdateDay={Today:yyyy\/MM\/dd}{vbCrLf}", encSjis)
 
         RunProgram()
 
