@@ -33,7 +33,7 @@ Partial Friend Class FormTargetPath
 
         DialogResult = DialogResult.OK
 
-        If ERR.Number <> 0 Then ERR.Clear()
+        If Err.Number <> 0 Then Err.Clear()
     End Sub
 
     Private Sub ButtonCancel_Click(eventSender As Object, eventArgs As EventArgs) Handles ButtonCancel.Click
@@ -45,51 +45,48 @@ Partial Friend Class FormTargetPath
 
         DialogResult = DialogResult.Cancel
 
-        If ERR.Number <> 0 Then ERR.Clear()
+        If Err.Number <> 0 Then Err.Clear()
     End Sub
 
     Private Sub FormTargetPath_Load(eventSender As Object, eventArgs As EventArgs) Handles MyBase.Load
 
         On Error Resume Next
-        Dim sFILENAME As String
+        Dim sInstIniFile As String
 
-        sFILENAME = gsAppPath & "LpInst.xml"
+        sInstIniFile = gsAppPath & "LpInst.xml"
 
         Me.Text = gsAppTitle
 
-        Dim sMsg As String
-        sMsg = GetXmlSettingStr(sFILENAME, "Bootstrap", "ExeVersion")
-
         With Me
-            fraPath.Text = GetXmlSettingStr(sFILENAME, "Bootstrap", "DispPathCaption")
-            lblComment.Text = GetXmlSettingStr(sFILENAME, "Bootstrap", "DispCommentCaption")
-            lblComment2.Text = GetXmlSettingStr(sFILENAME, "Bootstrap", "DispCommentCaption2")
+            fraPath.Text = GetXmlSettingStr(sInstIniFile, "Bootstrap", "DispPathCaption")
+            lblComment.Text = GetXmlSettingStr(sInstIniFile, "Bootstrap", "DispCommentCaption")
+            lblComment2.Text = GetXmlSettingStr(sInstIniFile, "Bootstrap", "DispCommentCaption2")
             If ThatsNull(gsTargetPath) = "" Then
                 ' The default folder is on the Windows drive, e.g. "C:\" followed by ExeInitDir.
-                gsTargetPath = AddYenMark(GetWindowsDir.Substring(0, 1) & ":\" & GetXmlSettingStr(sFILENAME, "Bootstrap", "ExeInitDir"))
+                gsTargetPath = AddYenMark(GetWindowsDir.Substring(0, 1) & ":\" & GetXmlSettingStr(sInstIniFile, "Bootstrap", "ExeInitDir"))
             End If
             TextDir.Text = gsTargetPath
         End With
-        If ERR.Number <> 0 Then ERR.Clear()
+        If Err.Number <> 0 Then Err.Clear()
     End Sub
 
     Private Function CheckInputErr() As Boolean
 
         CheckInputErr = False
 
-        Dim typHandle As New ClassHandleDatabase
+        Dim clsDb As New ClassHandleDatabase
 
         On Error Resume Next
 
-        Dim sFILENAME As String
+        Dim sInstIniFile As String
         Dim sExeName As String
         Dim sExeTitle As String
-        sFILENAME = gsAppPath & "LpInst.xml"
-        sExeName = GetXmlSettingStr(sFILENAME, "Bootstrap", "ExeName")
-        sExeTitle = GetXmlSettingStr(sFILENAME, "Bootstrap", "ExeTitle")
+        sInstIniFile = gsAppPath & "LpInst.xml"
+        sExeName = GetXmlSettingStr(sInstIniFile, "Bootstrap", "ExeName")
+        sExeTitle = GetXmlSettingStr(sInstIniFile, "Bootstrap", "ExeTitle")
 
         'アップデート対象は既にインストールされいてるソフトであることを確認する
-        If GetXmlSettingInteger(sFILENAME, "Bootstrap", "ChkExeName") Then
+        If GetXmlSettingInteger(sInstIniFile, "Bootstrap", "ChkExeName") Then
             If Not File.Exists(TextDir.Text & sExeName) Then
                 MsgBox("指定したフォルダには " & sExeTitle & " がインストールされていません。" & vbCrLf & _
                        "再度インストール先を設定してください。", vbCritical, gsAppTitle)
@@ -101,41 +98,41 @@ Partial Friend Class FormTargetPath
 
         'バージョンチェック
         Dim sVer As String
-        sVer = GetXmlSettingStr(sFILENAME, "Bootstrap", "ExeVersion")
+        sVer = GetXmlSettingStr(sInstIniFile, "Bootstrap", "ExeVersion")
 
         'アップデートする年度をチェック
-        If GetXmlSettingInteger(sFILENAME, "Bootstrap", "ChkExeYear") Then
+        If GetXmlSettingInteger(sInstIniFile, "Bootstrap", "ChkExeYear") Then
             Select Case glInstModel
                 ' Only these model ranges store the data year in LpSet.mdb. If the file is
                 ' missing, the year check is skipped.
                 Case 10 To 99, 320 To 399, 415 To 499
                     If File.Exists(TextDir.Text & "File\LpSet.mdb") Then
-                        typHandle.ConnectionPath = TextDir.Text & "File\LpSet.mdb"
-                        typHandle.ConnectionOpen("")
+                        clsDb.ConnectionPath = TextDir.Text & "File\LpSet.mdb"
+                        clsDb.ConnectionOpen("")
                         'アップデートする年度をチェック
-                        Dim dtmDateDB As String = typHandle.ExecuteScalarString("SELECT SetName FROM Environ WHERE ID=61;")
+                        Dim sSetName As String = clsDb.ExecuteScalarString("SELECT SetName FROM Environ WHERE ID=61;")
                         ' SetName of row 61 must begin with the digits of gnYear. An empty value
                         ' fails.
-                        If dtmDateDB = "" OrElse _
-                           dtmDateDB.StartsWith(gnYear.ToString) = False Then
+                        If sSetName = "" OrElse _
+                           sSetName.StartsWith(gnYear.ToString) = False Then
                             MsgBox("指定したフォルダの " & sExeTitle & " はバージョンが違います。" & vbCrLf & _
                                    "再度インストール先を設定して下さい。" & vbCrLf & vbCrLf & _
-                                   dtmDateDB, vbCritical, gsAppTitle)
+                                   sSetName, vbCritical, gsAppTitle)
                             CheckInputErr = True
                             ' Closes the connection before the early exit so the database is not
                             ' left open.
-                            typHandle.ConnectionClose("")
-                            typHandle.ConnectionDispose()
+                            clsDb.ConnectionClose("")
+                            clsDb.ConnectionDispose()
                             Exit Function
                         End If
-                        typHandle.ConnectionClose("")
-                        typHandle.ConnectionDispose()
+                        clsDb.ConnectionClose("")
+                        clsDb.ConnectionDispose()
                     End If
             End Select
         End If
 
         'プログラムをチェックする
-        If GetXmlSettingInteger(sFILENAME, "Bootstrap", "ChkExeVersion") Then
+        If GetXmlSettingInteger(sInstIniFile, "Bootstrap", "ChkExeVersion") Then
             'バージョンアップ対象の既存バージョンを取得する
             Dim slExeVersion As String
             slExeVersion = GetFileVersion(TextDir.Text & sExeName)
@@ -149,9 +146,9 @@ Partial Friend Class FormTargetPath
             End If
         End If
 
-        If GetXmlSettingInteger(sFILENAME, "Bootstrap", "ChkNumber") Then
+        If GetXmlSettingInteger(sInstIniFile, "Bootstrap", "ChkNumber") Then
             'APもしくは事務所プログラムが使用されてないパソコンか確認
-            If CheckNumber(GetXmlSettingInteger(sFILENAME, "Bootstrap", "ChkNumber")) = False Then
+            If CheckNumber(GetXmlSettingInteger(sInstIniFile, "Bootstrap", "ChkNumber")) = False Then
                 MsgBox("アップデート対象ではありません。", vbCritical, gsAppTitle)
                 CheckInputErr = True
                 Exit Function
@@ -159,11 +156,11 @@ Partial Friend Class FormTargetPath
         End If
 
         '自己更新プログラムの使用状況をチェック(ヘルプファイルを含む)
-        If GetXmlSettingInteger(sFILENAME, "Bootstrap", "ChkLoading") Then
+        If GetXmlSettingInteger(sInstIniFile, "Bootstrap", "ChkLoading") Then
             Dim sFileName2 As String
             ' Reads File1 through File100. An empty entry is skipped and does not end the scan.
             For i As Integer = 1 To 100 Step 1
-                sFileName2 = GetXmlSettingStr(sFILENAME, "BootstrapFiles", "File" & i.ToString)
+                sFileName2 = GetXmlSettingStr(sInstIniFile, "BootstrapFiles", "File" & i.ToString)
                 If sFileName2 <> "" Then
                     Dim sSP() As String
                     sSP = sFileName2.Split(","c)
@@ -195,13 +192,13 @@ Partial Friend Class FormTargetPath
         End If
 
         'プログラムをチェックする
-        sExeName = GetXmlSettingStr(sFILENAME, "FileChk", "ExeName")
+        sExeName = GetXmlSettingStr(sInstIniFile, "FileChk", "ExeName")
         Dim sExeInitDir As String
         ' This exe is looked up at its own configured folder, not in the chosen folder.
-        sExeInitDir = ToRealPath(GetXmlSettingStr(sFILENAME, "FileChk", "ExeInitDir"))
-        sVer = GetXmlSettingStr(sFILENAME, "FileChk", "ExeVersion")
+        sExeInitDir = ToRealPath(GetXmlSettingStr(sInstIniFile, "FileChk", "ExeInitDir"))
+        sVer = GetXmlSettingStr(sInstIniFile, "FileChk", "ExeVersion")
         If File.Exists(sExeInitDir & sExeName) Then
-            If GetXmlSettingInteger(sFILENAME, "FileChk", "ChkExeVersion") Then
+            If GetXmlSettingInteger(sInstIniFile, "FileChk", "ChkExeVersion") Then
                 'バージョンアップ対象の既存バージョンを取得する
                 Dim slExeVersion As String
                 slExeVersion = GetFileVersion(sExeInitDir & sExeName)
@@ -218,7 +215,7 @@ Partial Friend Class FormTargetPath
 
         Dim sFileEntry As String
         For i As Integer = 1 To 100 Step 1
-            sFileEntry = GetXmlSettingStr(sFILENAME, "BootstrapFiles", "File" & i.ToString)
+            sFileEntry = GetXmlSettingStr(sInstIniFile, "BootstrapFiles", "File" & i.ToString)
             If sFileEntry <> "" Then
                 Dim sSP() As String
                 sSP = sFileEntry.Split(","c)
@@ -255,7 +252,7 @@ Partial Friend Class FormTargetPath
             End If
         Next
 
-        If ERR.Number <> 0 Then ERR.Clear()
+        If Err.Number <> 0 Then Err.Clear()
     End Function
 
     Private Sub ButtonDir_Click(eventSender As Object, eventArgs As EventArgs) Handles ButtonDir.Click
@@ -288,7 +285,7 @@ Partial Friend Class FormTargetPath
             End With
         End Using
 
-        If ERR.Number <> 0 Then ERR.Clear()
+        If Err.Number <> 0 Then Err.Clear()
     End Sub
 
     Private Sub TextDir_Enter(eventSender As Object, eventArgs As EventArgs) Handles TextDir.Enter
@@ -300,7 +297,7 @@ Partial Friend Class FormTargetPath
             .SelectionLength = Len(.Text)
         End With
 
-        If ERR.Number <> 0 Then ERR.Clear()
+        If Err.Number <> 0 Then Err.Clear()
     End Sub
 End Class
 End Namespace

@@ -37,10 +37,8 @@ Friend Class FormTargetPath
     Private Sub FormTargetPath_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         On Error Resume Next
         Dim sInstXmlPath As String
-        Dim sExeVersion As String
         sInstXmlPath = gsAppPath & "LpInst.xml"
         Me.Text = gsAppTitle
-        sExeVersion = GetXmlSettingStr(sInstXmlPath, "Bootstrap", "ExeVersion")
         fraPath.Text = GetXmlSettingStr(sInstXmlPath, "Bootstrap", "DispPathCaption")
         lblComment.Text = GetXmlSettingStr(sInstXmlPath, "Bootstrap", "DispCommentCaption")
         lblComment2.Text = GetXmlSettingStr(sInstXmlPath, "Bootstrap", "DispCommentCaption2")
@@ -73,13 +71,13 @@ Friend Class FormTargetPath
         Dim sCurVersion As String
         Dim sNewVersion As String
         Dim sSetName As String
-        Dim dbName As String
+        Dim sExeInitDir As String
         Dim sFileList() As String
         Dim aExtParamsList() As String
         Dim sExeName As String
         Dim sExeTitle As String
         Dim nCount As Integer
-        Dim uLpSetDat As New ClassHandleDatabase
+        Dim clsDb As New ClassHandleDatabase
         Dim sInstXmlPath As String
         On Error Resume Next
         sInstXmlPath = gsAppPath & "LpInst.xml"
@@ -101,21 +99,21 @@ Friend Class FormTargetPath
                 ' when the file is absent, the year check is skipped.
                 Case 10 To 99, 320 To 399, 415 To 499
                     If System.IO.File.Exists(TextDir.Text & "File\LpSet.mdb") Then
-                        uLpSetDat.ConnectionPath = TextDir.Text & "File\LpSet.mdb"
-                        uLpSetDat.ConnectionOpen("")
-                        sSetName = uLpSetDat.ExecuteScalarString("SELECT SetName FROM Environ WHERE ID=61;")
+                        clsDb.ConnectionPath = TextDir.Text & "File\LpSet.mdb"
+                        clsDb.ConnectionOpen("")
+                        sSetName = clsDb.ExecuteScalarString("SELECT SetName FROM Environ WHERE ID=61;")
                         ' SetName must begin with gnYear as text. With gnYear 2024, "2024..."
                         ' passes, and an empty SetName fails.
                         If sSetName = "" OrElse sSetName.StartsWith(gnYear.ToString) = False Then
                             MsgBox("指定したフォルダの " & sExeTitle & " はバージョンが違います。" & vbCrLf & _
                                 "再度インストール先を設定して下さい。" & vbCrLf & vbCrLf & sSetName, MsgBoxStyle.Critical, gsAppTitle)
                             CheckInputErr = True
-                            uLpSetDat.ConnectionClose("")
-                            uLpSetDat.ConnectionDispose()
+                            clsDb.ConnectionClose("")
+                            clsDb.ConnectionDispose()
                             Exit Function
                         End If
-                        uLpSetDat.ConnectionClose("")
-                        uLpSetDat.ConnectionDispose()
+                        clsDb.ConnectionClose("")
+                        clsDb.ConnectionDispose()
                     End If
             End Select
         End If
@@ -141,11 +139,11 @@ Friend Class FormTargetPath
         If GetXmlSettingInteger(sInstXmlPath, "Bootstrap", "ChkLoading") Then
             ' Reads File1 to File100 and skips empty entries, so a gap does not end the scan.
             For nCount = 1 To 100
-                Dim tmp As String
-                Dim s As String
-                tmp = GetXmlSettingStr(sInstXmlPath, "BootstrapFiles", "File" & nCount.ToString)
-                If tmp <> "" Then
-                    sFileList = tmp.Split(","c)
+                Dim sFileEntry As String
+                Dim sFilePath As String
+                sFileEntry = GetXmlSettingStr(sInstXmlPath, "BootstrapFiles", "File" & nCount.ToString)
+                If sFileEntry <> "" Then
+                    sFileList = sFileEntry.Split(","c)
                     ' Pads the split entry to three fields so indexes 1 and 2 exist even when the
                     ' entry has fewer commas. For example, "a.dll,dir" gets an empty third field.
                     ' Fields past the third are dropped.
@@ -156,10 +154,10 @@ Friend Class FormTargetPath
                         If InStr(sFileList(0), "*") = 0 Then
                             ' The path checked is the second field's directory plus the file name
                             ' from the first field, not the target folder.
-                            s = sFileList(1) & System.IO.Path.GetFileName(sFileList(0))
-                            If System.IO.File.Exists(s) Then
-                                If IsFilesUsing(s) Then
-                                    MsgBox(s & " を現在使用中です。終了してから再度実行して下さい。", MsgBoxStyle.Critical, gsAppTitle)
+                            sFilePath = sFileList(1) & System.IO.Path.GetFileName(sFileList(0))
+                            If System.IO.File.Exists(sFilePath) Then
+                                If IsFilesUsing(sFilePath) Then
+                                    MsgBox(sFilePath & " を現在使用中です。終了してから再度実行して下さい。", MsgBoxStyle.Critical, gsAppTitle)
                                     CheckInputErr = True
                                     Err.Clear()
                                     Exit Function
@@ -173,11 +171,11 @@ Friend Class FormTargetPath
         ' This check uses the FileChk section and its own ExeInitDir, not TextDir. If that file
         ' does not exist, the check is skipped.
         sExeName = GetXmlSettingStr(sInstXmlPath, "FileChk", "ExeName")
-        dbName = ToRealPath(GetXmlSettingStr(sInstXmlPath, "FileChk", "ExeInitDir"))
+        sExeInitDir = ToRealPath(GetXmlSettingStr(sInstXmlPath, "FileChk", "ExeInitDir"))
         sNewVersion = GetXmlSettingStr(sInstXmlPath, "FileChk", "ExeVersion")
-        If System.IO.File.Exists(dbName & sExeName) Then
+        If System.IO.File.Exists(sExeInitDir & sExeName) Then
             If GetXmlSettingInteger(sInstXmlPath, "FileChk", "ChkExeVersion") Then
-                sCurVersion = GetFileVersion(dbName & sExeName)
+                sCurVersion = GetFileVersion(sExeInitDir & sExeName)
                 If GetVersionNumeric(CStr(ModuleMain.gnYear) & "." & sCurVersion) >= GetVersionNumeric(CStr(ModuleMain.gnYear) & "." & sNewVersion) Then
                     MsgBox("指定したフォルダには既に新しいプログラムがインストールされています。" & vbCrLf & _
                             "アップデートする必要がありません。" & vbCrLf & vbCrLf & "既存のバージョン： " & sExeName & "  Ver." & sCurVersion, MsgBoxStyle.Critical, gsAppTitle)
@@ -188,10 +186,10 @@ Friend Class FormTargetPath
         End If
         ' ファイルのダブルチェック
         For nCount = 1 To 100
-            Dim strFList As String
-            strFList = GetXmlSettingStr(sInstXmlPath, "BootstrapFiles", "File" & nCount.ToString)
-            If strFList <> "" Then
-                sFileList = strFList.Split(","c)
+            Dim sFileEntry As String
+            sFileEntry = GetXmlSettingStr(sInstXmlPath, "BootstrapFiles", "File" & nCount.ToString)
+            If sFileEntry <> "" Then
+                sFileList = sFileEntry.Split(","c)
                 ReDim Preserve sFileList(2)
                 sFileList(1) = ToRealPath(sFileList(1))
                 If Len(sFileList(0)) > 0 And InStr(sFileList(0), "*") = 0 Then
