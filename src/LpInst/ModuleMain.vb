@@ -44,7 +44,7 @@ Module ModuleMain
 
         Dim sCommand() As String
         Dim sInstIniFile As String
-        Dim sWork1 As String
+        Dim sUpdateDay As String
         Dim sAppIniFile As String
 
         If Len(Command) > 0 Then
@@ -92,7 +92,7 @@ Module ModuleMain
         gsCommonAppDataPath = AddYenMark(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData)) & "LandPlan\"
 
         'アプリケーションフォルダから指定があるかどうか
-        sWork1 = ""
+        sUpdateDay = ""
         gsTargetPath = ""
         ' File and section are built from type and year, e.g. model 50 with year 2020 reads
         ' LpML2000.xml, section ML2020.
@@ -106,7 +106,7 @@ Module ModuleMain
                 gsTargetPath = AddYenMark(sTargetPath)
             End If
 
-            sWork1 = GetXmlSettingStr(sAppIniFile, gsAppType & CStr(gnYear), "UpdateDay")
+            sUpdateDay = GetXmlSettingStr(sAppIniFile, gsAppType & CStr(gnYear), "UpdateDay")
 
         End If
 
@@ -117,12 +117,12 @@ Module ModuleMain
 
         ' UpdateDate.ini is read only when the XML gave no update day. It sits under the target
         ' folder, so the target must be resolved first.
-        If sWork1 = "" Then
+        If sUpdateDay = "" Then
             If System.IO.File.Exists(gsTargetPath & "Update\UpdateDate.ini") Then
                 Dim clsIniFile As New ClassHandleIniFile
                 clsIniFile.FileName = gsTargetPath & "Update\UpdateDate.ini"
                 clsIniFile.Section = gsAppType & CStr(gnYear)
-                sWork1 = clsIniFile.GetString("UpdateDay")
+                sUpdateDay = clsIniFile.GetString("UpdateDay")
                 clsIniFile = Nothing
             End If
         End If
@@ -134,13 +134,13 @@ Module ModuleMain
         ' The quiet update runs only when the target folder is known, an update day was found and
         ' the configured program file exists there. Otherwise the user chooses the path.
         If gsTargetPath <> "" Then
-            If sWork1 <> "" Then
+            If sUpdateDay <> "" Then
                 Dim sExeName As String = GetXmlSettingStr(sInstIniFile, "Bootstrap", "ExeName")
 
                 If System.IO.File.Exists(gsTargetPath & sExeName) Then
                     ' Quiet mode needs the recorded update day to fall on today's calendar day.
                     ' Any other day, earlier or later, keeps the path dialog.
-                    If DateDiff(DateInterval.Day, Now(), CDate(sWork1)) = 0 Then
+                    If DateDiff(DateInterval.Day, Now(), CDate(sUpdateDay)) = 0 Then
                         gbExecStandalone = False
                     End If
                 End If
@@ -199,7 +199,7 @@ Module ModuleMain
         Dim clsIniFile As ClassHandleIniFile
         Dim sKey As String = ""
         Dim sValue As String = ""
-        Dim sWork1 As String = ""
+        Dim sInstPath As String = ""
 
         Select Case glInstModel
             ' Only these model ranges read the shared LandPlan.Ini, field by field, because its
@@ -222,7 +222,7 @@ Module ModuleMain
                             ' discarded too.
                             If Not sValue.StartsWith(gnYear.ToString()) Then
                                 '現在起動中のプログラムのバージョンが一致しかない場合、強制的に関連パスを無効化する
-                                sWork1 = ""
+                                sInstPath = ""
                                 Exit Do
                             End If
                         End If
@@ -230,7 +230,7 @@ Module ModuleMain
                             If System.IO.Directory.Exists(DeleteYenMark(sValue)) Then
                                 '下記の書式となっていることが前提
                                 'EXEPATH      "C:\Program Files\EldeBex\ML2000\"
-                                sWork1 = sValue
+                                sInstPath = sValue
                             End If
                         End If
                     Loop
@@ -239,7 +239,7 @@ Module ModuleMain
 
         End Select
 
-        If ThatsNull(sWork1) = "" Then
+        If ThatsNull(sInstPath) = "" Then
             Dim sIniName As String = ""
             Dim sSection As String = ""
 
@@ -287,7 +287,7 @@ Module ModuleMain
                 clsIniFile = New ClassHandleIniFile
                 clsIniFile.FileName = gsCommonAppDataPath & sIniName
                 clsIniFile.Section = sSection
-                sWork1 = clsIniFile.GetString("InstPath")
+                sInstPath = clsIniFile.GetString("InstPath")
                 clsIniFile = Nothing
             End If
 
@@ -295,8 +295,8 @@ Module ModuleMain
 
         ' When no path is found the result stays Nothing, which VB's string comparison and Len
         ' treat as empty, so Main and ProcUpdate see no target.
-        If sWork1 <> "" Then
-            GetInstDirIniFile = AddYenMark(sWork1)
+        If sInstPath <> "" Then
+            GetInstDirIniFile = AddYenMark(sInstPath)
         End If
 
         If Err.Number <> 0 Then
@@ -549,12 +549,12 @@ Module ModuleMain
     ''' </summary>
     Private Sub GetIniLineToValue(ByRef sLine As String, ByRef sValue() As String)
 
-        Dim nWork1 As Integer
-        Dim sFuncName As String
+        Dim nPos As Integer
+        Dim sValueList As String
 
-        nWork1 = InStr(sLine, "=")
-        sFuncName = Right(sLine, Len(sLine) - nWork1)
-        sValue = Split(sFuncName, ",")
+        nPos = InStr(sLine, "=")
+        sValueList = Right(sLine, Len(sLine) - nPos)
+        sValue = Split(sValueList, ",")
 
     End Sub
 
@@ -663,8 +663,8 @@ Module ModuleMain
                 Case "BACKUPOLD"
 
                     Dim sFileName As String
-                    Dim sExName As String
-                    Dim nWork1 As Integer
+                    Dim sOldName As String
+                    Dim nDotPos As Integer
 
                     DialogWait.Message2 = "ファイルコピー中..."
 
@@ -674,19 +674,19 @@ Module ModuleMain
                     ' stamp, plus .old. For example, LpSet.mdb becomes LpSet, then the stamp, then
                     ' .old. A name with no dot keeps its full name, and a backup from the same
                     ' minute is replaced.
-                    nWork1 = InStr(sFileName, ".")
-                    If nWork1 <= 0 Then
-                        sExName = sFileName & gsToday & ".old"
+                    nDotPos = InStr(sFileName, ".")
+                    If nDotPos <= 0 Then
+                        sOldName = sFileName & gsToday & ".old"
                     Else
-                        sExName = Left(sFileName, nWork1 - 1) & gsToday & ".old"
+                        sOldName = Left(sFileName, nDotPos - 1) & gsToday & ".old"
                     End If
 
-                    If System.IO.File.Exists(sDir & sExName) Then
-                        Kill(sDir & sExName)
+                    If System.IO.File.Exists(sDir & sOldName) Then
+                        Kill(sDir & sOldName)
                     End If
 
                     If System.IO.File.Exists(sDir & sFileName) Then
-                        FileCopy(sDir & sFileName, sDir & sExName)
+                        FileCopy(sDir & sFileName, sDir & sOldName)
                     End If
 
                 Case "DELETE"
@@ -724,61 +724,61 @@ Module ModuleMain
                     Else
                         DialogWait.Message2 = System.IO.Path.GetFileName(sName) & "をインストール中..."
                         Dim sFileName As String
-                        Dim sExName As String
-                        Dim nWork1 As Integer
-                        Dim bWork As Boolean
-                        Dim sWork2 As String
+                        Dim sOldName As String
+                        Dim nDotPos As Integer
+                        Dim bCopy As Boolean
+                        Dim sFileVersion As String
 
                         sFileName = System.IO.Path.GetFileName(sName)
 
-                        bWork = True
+                        bCopy = True
                         Select Case UCase(sOption)
                             Case "SAVEOLD"
 
-                                nWork1 = InStr(sFileName, ".")
-                                If nWork1 <= 0 Then
-                                    sExName = sFileName & gsToday & ".old"
+                                nDotPos = InStr(sFileName, ".")
+                                If nDotPos <= 0 Then
+                                    sOldName = sFileName & gsToday & ".old"
                                 Else
-                                    sExName = Left(sFileName, nWork1 - 1) & gsToday & ".old"
+                                    sOldName = Left(sFileName, nDotPos - 1) & gsToday & ".old"
                                 End If
 
-                                If System.IO.File.Exists(sDir & sExName) Then
-                                    Kill(sDir & sExName)
+                                If System.IO.File.Exists(sDir & sOldName) Then
+                                    Kill(sDir & sOldName)
                                 End If
 
                                 If System.IO.File.Exists(sDir & sFileName) Then
                                     ' SAVEOLD moves the current file away by renaming it, whereas
                                     ' BACKUPOLD copies it and leaves it in place.
-                                    Rename(sDir & sFileName, sDir & sExName)
+                                    Rename(sDir & sFileName, sDir & sOldName)
                                 End If
 
                             Case "NOTOVERWRITE"
 
                                 If System.IO.File.Exists(sDir & sFileName) Then
-                                    bWork = False
+                                    bCopy = False
                                 End If
 
                             Case "ISEXISTOVERWRITE"
 
                                 ' Copies only over a file that already exists; a missing file
                                 ' stays missing.
-                                bWork = System.IO.File.Exists(sDir & sFileName)
+                                bCopy = System.IO.File.Exists(sDir & sFileName)
 
                             Case "EXECHECKVERSION"
 
                                 If System.IO.File.Exists(sDir & sFileName) Then
 
-                                    sWork2 = GetFileVersion(sDir & sFileName)
+                                    sFileVersion = GetFileVersion(sDir & sFileName)
                                     ' The copy is skipped when the installed file's version is
                                     ' equal to or higher than the one in the option's second part.
-                                    If GetVersionNumeric(sWork2) >= GetVersionNumeric(sTable(1)) Then
-                                        bWork = False
+                                    If GetVersionNumeric(sFileVersion) >= GetVersionNumeric(sTable(1)) Then
+                                        bCopy = False
                                     End If
 
                                 End If
                         End Select
 
-                        If bWork Then
+                        If bCopy Then
                             If System.IO.File.Exists(sDir & sFileName) Then
                                 Kill(sDir & sFileName)
                             End If
@@ -811,20 +811,20 @@ Module ModuleMain
         Dim clsDbS As New ClassHandleDatabase
         Dim clsDbD As New ClassHandleDatabase
 
-        Dim sWork() As String
+        Dim asSubOption() As String
         ' The fourth option part reads "arg|source|major|minor|build|flag", e.g.
         ' "x|LpSource.mdb|5|2|0|TRUE". It is padded to six parts, and its first part replaces
         ' sOptions(3) in the caller's array.
-        sWork = Split(sOptions(3), "|")
-        ReDim Preserve sWork(5)
+        asSubOption = Split(sOptions(3), "|")
+        ReDim Preserve asSubOption(5)
 
-        sOptions(3) = sWork(0)
-        sSourcePath = gsAppPath & sWork(1)
+        sOptions(3) = asSubOption(0)
+        sSourcePath = gsAppPath & asSubOption(1)
 
-        Dim nMajorVer As Integer = ThatsNullInt(sWork(2))
-        Dim nMinorVer As Integer = ThatsNullInt(sWork(3))
-        Dim nBuildVer As Integer = ThatsNullInt(sWork(4))
-        Dim bVersionIsString As Boolean = (UCase(sWork(5)) = "TRUE")
+        Dim nMajorVer As Integer = ThatsNullInt(asSubOption(2))
+        Dim nMinorVer As Integer = ThatsNullInt(asSubOption(3))
+        Dim nBuildVer As Integer = ThatsNullInt(asSubOption(4))
+        Dim bTargetVersionUpdate As Boolean = (UCase(asSubOption(5)) = "TRUE")
 
         ' A major version that is 0 or missing stops the step with a message.
         If Len(sSourcePath) = 0 Or nMajorVer = 0 Then
@@ -861,7 +861,7 @@ Module ModuleMain
 
                 ' The version is written only when the flag part is TRUE and the copy went through,
                 ' as "major,minor,build", e.g. "5,2,0".
-                If bVersionIsString And Err.Number = 0 Then
+                If bTargetVersionUpdate And Err.Number = 0 Then
                     LetDBVersionString(clsDbD, nMajorVer & "," & nMinorVer & "," & nBuildVer, "")
                 End If
 
