@@ -183,27 +183,27 @@ Module ModuleFunction
         On Error Resume Next
 
         Dim sTargetCriInd As String
-        Dim sTargetCriINdRel As String
+        Dim sCommentField As String
         Select Case UCase(sTable)
             Case "CRI"
-                sTargetCriInd = "Cri_Ind" : sTargetCriINdRel = "コメント"
+                sTargetCriInd = "Cri_Ind" : sCommentField = "コメント"
             Case "CRI_KB"
-                sTargetCriInd = "Cri_IndKB" : sTargetCriINdRel = "コメント_建設物価"
+                sTargetCriInd = "Cri_IndKB" : sCommentField = "コメント_建設物価"
             Case Else
-                sTargetCriInd = "" : sTargetCriINdRel = ""
+                sTargetCriInd = "" : sCommentField = ""
         End Select
 
         MakeLinkTable(dbSource, dbTarget, sTable, "LinkHikitugi")
 
-        Using dt_Source_Cri = dbTarget.DataTable("SELECT * FROM 地区名")
-            Dim sTargetCdDb = ""
-            If dt_Source_Cri.Rows.Count > 0 Then
+        Using dt_Area = dbTarget.DataTable("SELECT * FROM 地区名")
+            Dim sSetList = ""
+            If dt_Area.Rows.Count > 0 Then
                 Dim bCopied(9) As Boolean
                 Dim dCoefficient(9) As Decimal
                 Dim iCoefficient(9) As Integer
-                For i = 0 To dt_Source_Cri.Rows.Count - 1
-                    Dim iTargetIndex = ThatsNullInt(dt_Source_Cri.Rows(i)("ID"))
-                    Dim sCoefficient = Split(ThatsNull(dt_Source_Cri.Rows(i)(sTargetCriINdRel)), ",")
+                For i = 0 To dt_Area.Rows.Count - 1
+                    Dim iTargetIndex = ThatsNullInt(dt_Area.Rows(i)("ID"))
+                    Dim sCoefficient = Split(ThatsNull(dt_Area.Rows(i)(sCommentField)), ",")
                     ReDim Preserve sCoefficient(2)
                     If Trim(sCoefficient(1)) = "×" Then
                         dCoefficient(iTargetIndex - 1) = ThatsNullNum(sCoefficient(2)) / 100.0#
@@ -213,26 +213,26 @@ Module ModuleFunction
                         Dim sPrefName = GetPrefFullName(sTarget)
                         If dbSource.IsExistDbField(sTable, sPrefName) Then
                             bCopied(iTargetIndex - 1) = True
-                            sTargetCdDb = sTargetCdDb & "," & sTable & ".Price" & ThatsNull(iTargetIndex) & "=LinkHikitugi." & sPrefName
+                            sSetList = sSetList & "," & sTable & ".Price" & ThatsNull(iTargetIndex) & "=LinkHikitugi." & sPrefName
                         End If
                     End If
                 Next i
-                If sTargetCdDb <> "" Then
-                    sTargetCdDb = Mid(sTargetCdDb, 2)
-                    dbTarget.Execute("UPDATE " & sTable & " INNER JOIN LinkHikitugi ON " & sTable & ".Code=LinkHikitugi.Code SET " & sTargetCdDb)
+                If sSetList <> "" Then
+                    sSetList = Mid(sSetList, 2)
+                    dbTarget.Execute("UPDATE " & sTable & " INNER JOIN LinkHikitugi ON " & sTable & ".Code=LinkHikitugi.Code SET " & sSetList)
                 End If
 
-                sTargetCdDb = ""
+                sSetList = ""
                 For i = 1 To 10
                     If Not bCopied(i - 1) Then
                         If dCoefficient(i - 1) <> 0 And iCoefficient(i - 1) <> 0 Then
-                            sTargetCdDb = sTargetCdDb & "," & sTable & ".Price" & ThatsNull(i) & "=INT(" & sTable & ".Price" & ThatsNull(iCoefficient(i - 1)) & "*" & ThatsNull(dCoefficient(i - 1)) & ")"
+                            sSetList = sSetList & "," & sTable & ".Price" & ThatsNull(i) & "=INT(" & sTable & ".Price" & ThatsNull(iCoefficient(i - 1)) & "*" & ThatsNull(dCoefficient(i - 1)) & ")"
                         End If
                     End If
                 Next i
-                If sTargetCdDb <> "" Then
-                    sTargetCdDb = Mid(sTargetCdDb, 2)
-                    dbTarget.Execute("UPDATE " & sTable & " INNER JOIN LinkHikitugi ON " & sTable & ".Code=LinkHikitugi.Code SET " & sTargetCdDb)
+                If sSetList <> "" Then
+                    sSetList = Mid(sSetList, 2)
+                    dbTarget.Execute("UPDATE " & sTable & " INNER JOIN LinkHikitugi ON " & sTable & ".Code=LinkHikitugi.Code SET " & sSetList)
                 End If
 
                 For i = 1 To 10
@@ -419,15 +419,15 @@ Module ModuleFunction
         dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET Cri.[Code]=LinkHikitugi.[Code],Cri.[cName]=LinkHikitugi.[cName],Cri.[cStand]=LinkHikitugi.[cStand],Cri.[cUnit]=LinkHikitugi.[cUnit];")
 
         '-- 物価更新
-        Using dt_Source_Cri = dbTarget.DataTable("SELECT * FROM 地区名")
-            Dim sTargetCdDb = ""
-            If dt_Source_Cri.Rows.Count > 0 Then
+        Using dt_Area = dbTarget.DataTable("SELECT * FROM 地区名")
+            Dim sSetList = ""
+            If dt_Area.Rows.Count > 0 Then
                 Dim bCopied(9) As Boolean
                 Dim dCoefficient(9) As Decimal
                 Dim iCoefficient(9) As Integer
-                For i = 0 To dt_Source_Cri.Rows.Count - 1
-                    Dim iTargetIndex = ThatsNullInt(dt_Source_Cri.Rows(i)("ID"))
-                    Dim sCoefficient = Split(ThatsNull(dt_Source_Cri.Rows(i)("コメント")), ",")
+                For i = 0 To dt_Area.Rows.Count - 1
+                    Dim iTargetIndex = ThatsNullInt(dt_Area.Rows(i)("ID"))
+                    Dim sCoefficient = Split(ThatsNull(dt_Area.Rows(i)("コメント")), ",")
                     ReDim Preserve sCoefficient(2)
                     If Trim(sCoefficient(1)) = "×" Then
                         dCoefficient(iTargetIndex - 1) = ThatsNullNum(sCoefficient(2)) / 100.0#
@@ -437,26 +437,26 @@ Module ModuleFunction
                         Dim sPrefName = GetPrefFullName(sTarget)
                         If dbSource.IsExistDbField("Cri", sPrefName) Then
                             bCopied(iTargetIndex - 1) = True
-                            sTargetCdDb = sTargetCdDb & ",Cri.Price" & ThatsNull(iTargetIndex) & "=LinkHikitugi." & sPrefName
+                            sSetList = sSetList & ",Cri.Price" & ThatsNull(iTargetIndex) & "=LinkHikitugi." & sPrefName
                         End If
                     End If
                 Next i
-                If sTargetCdDb <> "" Then
-                    sTargetCdDb = Mid(sTargetCdDb, 2)
-                    dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET " & sTargetCdDb)
+                If sSetList <> "" Then
+                    sSetList = Mid(sSetList, 2)
+                    dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET " & sSetList)
                 End If
 
-                sTargetCdDb = ""
+                sSetList = ""
                 For i = 1 To 10
                     If Not bCopied(i - 1) Then
                         If dCoefficient(i - 1) <> 0 And iCoefficient(i - 1) <> 0 Then
-                            sTargetCdDb = sTargetCdDb & ",Cri.Price" & ThatsNull(i) & "=INT(Cri.Price" & ThatsNull(iCoefficient(i - 1)) & "*" & ThatsNull(dCoefficient(i - 1)) & ")"
+                            sSetList = sSetList & ",Cri.Price" & ThatsNull(i) & "=INT(Cri.Price" & ThatsNull(iCoefficient(i - 1)) & "*" & ThatsNull(dCoefficient(i - 1)) & ")"
                         End If
                     End If
                 Next i
-                If sTargetCdDb <> "" Then
-                    sTargetCdDb = Mid(sTargetCdDb, 2)
-                    dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET " & sTargetCdDb)
+                If sSetList <> "" Then
+                    sSetList = Mid(sSetList, 2)
+                    dbTarget.Execute("UPDATE Cri INNER JOIN LinkHikitugi ON Cri.Code=LinkHikitugi.Code SET " & sSetList)
                 End If
 
                 For i = 1 To 10
@@ -1270,7 +1270,7 @@ NEXT_isd:
 
         Dim sTargetSource As String
         Dim sTargetDir As String
-        Dim sTargetHi As String
+        Dim sDBVersion As String
 
         Dim dbSource = New ClassHandleDatabase
         Dim dbSourceHi = New ClassHandleDatabase
@@ -1297,18 +1297,18 @@ NEXT_isd:
                 MakeBackupFile(sTargetDir)
                 dbTarget.ConnectionPath = sTargetDir : dbTarget.ConnectionOpen("")
 
-                sTargetHi = dbTarget.ExecuteScalarString("SELECT Comment FROM Version") & ","
+                sDBVersion = dbTarget.ExecuteScalarString("SELECT Comment FROM Version") & ","
 
-                If InStr(sTargetHi, "201907_造園+被災,") > 0 Then
+                If InStr(sDBVersion, "201907_造園+被災,") > 0 Then
                     '-- 造園時の被災（説明書）
                     CopyTable(dbSource, dbTarget, "Val_IndExplain_Hisai,Val_IndExplain")
-                ElseIf InStr(sTargetHi, "201907_土木+被災,") > 0 Then
+                ElseIf InStr(sDBVersion, "201907_土木+被災,") > 0 Then
                     '-- 土木時の被災（説明書）
                     CopyTable(dbSource, dbTarget, "Val_IndExplain_Hisai,Val_IndExplain")
-                ElseIf InStr(sTargetHi, "201907_造園+被災熊本,") > 0 Then
+                ElseIf InStr(sDBVersion, "201907_造園+被災熊本,") > 0 Then
                     '-- 造園時の被災（説明書）
                     CopyTable(dbSource, dbTarget, "Val_IndExplain_HisaiK,Val_IndExplain")
-                ElseIf InStr(sTargetHi, "201907_土木+被災熊本,") > 0 Then
+                ElseIf InStr(sDBVersion, "201907_土木+被災熊本,") > 0 Then
                     '-- 土木時の被災（説明書）
                     CopyTable(dbSource, dbTarget, "Val_IndExplain_HisaiK,Val_IndExplain")
                 End If
@@ -1337,13 +1337,13 @@ NEXT_isd:
                 CopyTable(dbSource, dbTarget, "Val870", , "Code")
                 HikitugiUserDataAfter(dbSource, dbTarget, "Val870")
 
-                If InStr(sTargetHi, "201907_造園+被災,") > 0 Then
+                If InStr(sDBVersion, "201907_造園+被災,") > 0 Then
                     CopyTable(dbSource, dbTarget, "Val810_Ind_Hisai,Val810_Ind")
-                ElseIf InStr(sTargetHi, "201907_土木+被災,") > 0 Then
+                ElseIf InStr(sDBVersion, "201907_土木+被災,") > 0 Then
                     CopyTable(dbSource, dbTarget, "Val810_Ind_Hisai,Val810_Ind")
-                ElseIf InStr(sTargetHi, "201907_造園+被災熊本,") > 0 Then
+                ElseIf InStr(sDBVersion, "201907_造園+被災熊本,") > 0 Then
                     CopyTable(dbSource, dbTarget, "Val810_Ind_HisaiK,Val810_Ind")
-                ElseIf InStr(sTargetHi, "201907_土木+被災熊本,") > 0 Then
+                ElseIf InStr(sDBVersion, "201907_土木+被災熊本,") > 0 Then
                     CopyTable(dbSource, dbTarget, "Val810_Ind_HisaiK,Val810_Ind")
                 End If
 
@@ -2462,8 +2462,7 @@ NEXT_isd:
                 bExit = False
                 For i = 1 To 2
                     sMDB = ThatsNull(Choose(i, "LpCri", "LpVal")) & ".mdb"
-                    Dim sMssage As String = sDirectory & sMDB
-                    If Not CheckFileAccess(sMssage) Then
+                    If Not CheckFileAccess(sDirectory & sMDB) Then
                         bExit = True
                         If MsgBox("更新対象のファイルが使用中です。（" & sMDB & "）" & vbCrLf & _
                                   "関連ソフトを終了してから「OK」ボタンをクリックして再実行してください。" & vbCrLf & vbCrLf & _
@@ -3015,7 +3014,6 @@ NEXT_isd:
         Dim sTargetFolder = gsTargetPath & "File\2020年度(令和3年3月労務更新)\"
         sTargetDir = sTargetFolder & "\LpCri.mdb"
 
-        Dim bUdate As Boolean = True
         If Directory.Exists(sTargetFolder) Then
             If nVersion = 0 Then Exit Sub
 

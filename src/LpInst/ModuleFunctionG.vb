@@ -16,8 +16,6 @@ Module ModuleFunctionG
 		' DB処理用クラス.
 		Dim dbTarget As New ClassHandleDatabase
 
-		Dim i As Integer
-
 		' ログオン対象ファイルが無ければ抜ける.
 		Dim sTarget As String = gsTargetPath & "File\LpMasta.mdb"
 		If Not System.IO.File.Exists(sTarget) Then Exit Sub
@@ -189,11 +187,11 @@ Module ModuleFunctionG
 		' both NowCode and Recode set.
 		Dim dt As DataTable = dbUke.DataTable("SELECT UkeCode FROM Uke WHERE (((Val([UkeCode])) In (SELECT Ukes.UkeCode From Ukes WHERE (((Ukes.[NowCode])<>'') AND ((Ukes.[Recode])<>'')) GROUP BY Ukes.UkeCode)) AND ((Uke.MitumoriLandFile)=False));")
 		' The backup and updates run only when such rows exist.
-		Dim bMitham As Boolean = dt.Rows.Count > 0
+		Dim bProc As Boolean = dt.Rows.Count > 0
 		dbUke.ConnectionClose()
 		dbUke.ConnectionDispose()
 
-		If bMitham Then
+		If bProc Then
 
 			' バックアップを作成する.
 			MakeBackupFile(sTarget, False)
