@@ -30,8 +30,6 @@ Namespace LpInst2025
             Dim sLinkPath As String
             Dim sCreatePath As String
             Dim sLinkArguments As String
-            Dim bPrivate As Boolean
-            Dim sParent As String
             Dim ii As Integer
 
             If Not GetFileInstList(sInitPath, FileInst) Then
@@ -63,8 +61,6 @@ Namespace LpInst2025
                                 sCreatePath = sMakePath & FileInst(ii).sFolderName
                                 sLinkName = FileInst(ii).sLinkName
                                 sLinkArguments = RepairShortCutReplaceFolder(sInitPath, FileInst(ii).sLinkArguments)
-                                bPrivate = True
-                                sParent = FileInst(ii).sParent
 
                                 MakeShortCut(sCreatePath, sLinkName, sLinkPath, sLinkArguments)
                             End If
@@ -183,17 +179,13 @@ ErrorHandler:
 
             On Error Resume Next
 
-            Dim sPath As String
             Dim sRecord As String
-            Dim strLine As String
-            Dim HenkouPath As String
             Dim sSplit() As String
             Dim Fno As Integer
             Dim ShellLinkIdx As Integer
 
             '// スタート　
             ReDim ShellLink(0)
-            sPath = ModuleProc.AddYenMark(My.Application.Info.DirectoryPath)
             ' If the settings file is missing, the function returns False and RepairShortCut does
             ' nothing.
             If File.Exists(sInitPath) = True Then
