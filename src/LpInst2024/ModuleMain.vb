@@ -43,20 +43,20 @@ Module ModuleMain
 	Friend Sub Main()
 		Dim sTempPath As String
 
-		Dim sVersion As String
-		Dim sIniPathName As String
-		Dim sGetPath As String
+		Dim sUpdateDay As String
+		Dim sAppTypeXmlPath As String
+		Dim sInstPath As String
 
-		Dim sIniValue() As String
+		Dim asArray() As String
 
 		On Error Resume Next
 
 		' ------------------------------------------------------------------
 		' ステータス情報初期設定
 		If Len(Command()) > 0 Then
-			sIniValue = GetCommandArray(Command())
-			gsAppPath = sIniValue(0)
-			sIniValue = Nothing
+			asArray = GetCommandArray(Command())
+			gsAppPath = asArray(0)
+			asArray = Nothing
 		Else
 			gsAppPath = My.Application.Info.DirectoryPath
 		End If
@@ -85,26 +85,26 @@ Module ModuleMain
 
 		gsCommonAppDataPath = AddYenMark(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)) & "LandPlan\"
 		sTempPath = AddYenMark(Path.GetTempPath) & "LandPlan\"
-		sVersion = ""
-		sIniPathName = ""
+		sUpdateDay = ""
+		sAppTypeXmlPath = ""
 		gsTargetPath = ""
 
 		' The copy in the user's temp folder takes precedence over the one in common application
 		' data.
 		If File.Exists(sTempPath & "Lp" & gsAppId & "2000.xml") Then
-			sIniPathName = sTempPath & "Lp" & gsAppId & "2000.xml"
+			sAppTypeXmlPath = sTempPath & "Lp" & gsAppId & "2000.xml"
 		Else
 			If File.Exists(gsCommonAppDataPath & "Lp" & gsAppId & "2000.xml") Then
-				sIniPathName = gsCommonAppDataPath & "Lp" & gsAppId & "2000.xml"
+				sAppTypeXmlPath = gsCommonAppDataPath & "Lp" & gsAppId & "2000.xml"
 			End If
 		End If
 
-		If sIniPathName <> "" Then
-			sGetPath = GetXmlSettingStr(sIniPathName, gsAppId & gnYear, "InstPath")
-			If Directory.Exists(sGetPath) Then
-				gsTargetPath = AddYenMark(sGetPath)
+		If sAppTypeXmlPath <> "" Then
+			sInstPath = GetXmlSettingStr(sAppTypeXmlPath, gsAppId & gnYear, "InstPath")
+			If Directory.Exists(sInstPath) Then
+				gsTargetPath = AddYenMark(sInstPath)
 			End If
-			sVersion = GetXmlSettingStr(sIniPathName, gsAppId & gnYear, "UpdateDay")
+			sUpdateDay = GetXmlSettingStr(sAppTypeXmlPath, gsAppId & gnYear, "UpdateDay")
 		End If
 		' If no usable install path is found, gsTargetPath can remain empty. ProcUpdate then
 		' returns immediately without installing.
@@ -114,13 +114,13 @@ Module ModuleMain
 
 		' For the GA family, UpdateDate.ini in the target is always consulted and overrides any
 		' day read from the XML.
-		If sVersion = "" Or gsAppId = "GA" Then
+		If sUpdateDay = "" Or gsAppId = "GA" Then
 			If File.Exists(gsTargetPath & "Update\UpdateDate.ini") Then
-				Dim ClsGetIni As New ClassHandleIniFile
-				ClsGetIni.FileName = gsTargetPath & "Update\UpdateDate.ini"
-				ClsGetIni.Section = gsAppId & gnYear
-				sVersion = ClsGetIni.GetString("UpdateDay")
-				ClsGetIni = Nothing
+				Dim clsIniFile As New ClassHandleIniFile
+				clsIniFile.FileName = gsTargetPath & "Update\UpdateDate.ini"
+				clsIniFile.Section = gsAppId & gnYear
+				sUpdateDay = clsIniFile.GetString("UpdateDay")
+				clsIniFile = Nothing
 			End If
 		End If
 
@@ -130,13 +130,13 @@ Module ModuleMain
 		gbExecAuto = False
 
 		If gsTargetPath <> "" Then
-			If sVersion <> "" Then
-				Dim sEXEName As String
-				sEXEName = GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeName")
-				If File.Exists(gsTargetPath & sEXEName) Then
+			If sUpdateDay <> "" Then
+				Dim sExeName As String
+				sExeName = GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeName")
+				If File.Exists(gsTargetPath & sExeName) Then
 					' Automatic mode needs the recorded update day to equal today and the target
 					' exe to already exist. Otherwise the user is asked to pick the target folder.
-					If DateDiff(DateInterval.Day, Now, CDate(sVersion)) = 0 Then
+					If DateDiff(DateInterval.Day, Now, CDate(sUpdateDay)) = 0 Then
 						gbExecAuto = True
 					End If
 				End If
@@ -149,11 +149,11 @@ Module ModuleMain
 		DialogWait = New FormWait
 		If gbExecAuto = False Then
 			' ターゲットフォルダーを選択する
-			Using dlgtgt As New FormTargetPath
+			Using frmTargetPath As New FormTargetPath
 				' In interactive mode the wait form is shown modeless while the update runs. It is
 				' then reopened modally so the result stays on screen until OK, which ProcUpdate
 				' enables. Automatic mode closes it without waiting.
-				If dlgtgt.ShowDialog = DialogResult.OK Then
+				If frmTargetPath.ShowDialog = DialogResult.OK Then
 					DialogWait.Show()
 					ProcUpdate(False)
 					DialogWait.Hide()
@@ -189,15 +189,13 @@ Module ModuleMain
 						' the exe is looked for.
 						sNetPath = sNetPath.Substring(0, sNetPath.Length - 5)
 					End If
-					Dim sAppIni As String
 					Dim sServerEXE As String
-					sAppIni = gsAppPath & "LpInst.xml"
-					sServerEXE = GetXmlSettingStr(sAppIni, "Bootstrap", "ExeName")
+					sServerEXE = GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeName")
 					If File.Exists(sNetPath & sServerEXE) Then
 						Dim sServerEXEVersion As String
 						Dim sClientEXEVersion As String
 
-						sClientEXEVersion = GetXmlSettingStr(sAppIni, "Bootstrap", "ExeVersion")
+						sClientEXEVersion = GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeVersion")
 						sServerEXEVersion = GetFileVersion(sNetPath & sServerEXE)
 
 						' Both versions get the year prefixed so they are compared on the same
@@ -232,8 +230,8 @@ Module ModuleMain
 								DialogWait = New FormWait
 								If gbExecAuto = False Then
 									' ターゲットフォルダーを選択する
-									Using dlgtgt As New FormTargetPath
-										If dlgtgt.ShowDialog = DialogResult.OK Then
+									Using frmTargetPath As New FormTargetPath
+										If frmTargetPath.ShowDialog = DialogResult.OK Then
 											DialogWait.Show()
 											ProcUpdate(False)
 											DialogWait.Hide()
@@ -263,10 +261,10 @@ Module ModuleMain
 	'------------------------------------------------------------------
 	Private Function GetInstDirIniFile() As String
 		On Error Resume Next
-		Dim ClsGetIni As ClassHandleIniFile
-		Dim strReadData1 As String = ""
-		Dim strReadData2 As String = ""
-		Dim InstPath As String = ""
+		Dim clsIniFile As ClassHandleIniFile
+		Dim sKey As String = ""
+		Dim sValue As String = ""
+		Dim sInstPath As String = ""
 		Select Case glInstModel
 			Case 10 To 99, 320 To 399
 				If File.Exists(gsCommonAppDataPath & "LandPlan.Ini") Then
@@ -276,50 +274,50 @@ Module ModuleMain
 					' Lines are read in pairs as key and value. An EXEVERSION value that does not
 					' start with the configured year discards any path found and stops reading, so
 					' the next fallback is used.
-					Do Until EOF(1)
-						Input(1, strReadData1)
-						Input(1, strReadData2)
-						If strReadData1.ToUpper.StartsWith("EXEVERSION") Then
-							If strReadData2.StartsWith(gnYear.ToString()) = False Then
-								InstPath = ""
+					Do Until EOF(FileNum)
+						Input(FileNum, sKey)
+						Input(FileNum, sValue)
+						If sKey.ToUpper.StartsWith("EXEVERSION") Then
+							If sValue.StartsWith(gnYear.ToString()) = False Then
+								sInstPath = ""
 								Exit Do
 							End If
 						End If
-						If strReadData1.ToUpper.StartsWith("EXEPATH") Then
-							If Directory.Exists(DeleteYenMark(strReadData2)) Then InstPath = strReadData2
+						If sKey.ToUpper.StartsWith("EXEPATH") Then
+							If Directory.Exists(DeleteYenMark(sValue)) Then sInstPath = sValue
 						End If
 					Loop
 					FileClose(FileNum)
 				End If
 		End Select
-		If ThatsNull(InstPath) = "" Then
-			Dim strMLDataTmp As String = ""
-			Dim strSectionName As String = ""
+		If ThatsNull(sInstPath) = "" Then
+			Dim sIniName As String = ""
+			Dim sSection As String = ""
 			Select Case glInstModel
 				Case 0 To 99
-					strMLDataTmp = "LpML2000.ini"
-					strSectionName = "ML" & gnYear
+					sIniName = "LpML2000.ini"
+					sSection = "ML" & gnYear
 				Case 100
-					strMLDataTmp = "LpKL99.ini"
-					strSectionName = "KL99"
+					sIniName = "LpKL99.ini"
+					sSection = "KL99"
 				Case 101 To 199
-					strMLDataTmp = "LpKL2000.ini"
-					strSectionName = "KL2000"
+					sIniName = "LpKL2000.ini"
+					sSection = "KL2000"
 				Case 200 To 299
-					strMLDataTmp = "LpGL2000.ini"
-					strSectionName = "GL2000"
+					sIniName = "LpGL2000.ini"
+					sSection = "GL2000"
 				Case 300 To 399
-					strMLDataTmp = "LpCL2000.ini"
-					strSectionName = "CL" & gnYear
+					sIniName = "LpCL2000.ini"
+					sSection = "CL" & gnYear
 				Case 400 To 499
-					strMLDataTmp = "LpGA2000.ini"
+					sIniName = "LpGA2000.ini"
 					Select Case glInstModel
 						Case 400 To 409
-							strSectionName = "GA2000"
+							sSection = "GA2000"
 						Case 410 To 414
-							strSectionName = "GA2008"
+							sSection = "GA2008"
 						Case 415 To 499
-							strSectionName = "GA2015"
+							sSection = "GA2015"
 					End Select
 				Case 600
 
@@ -327,28 +325,28 @@ Module ModuleMain
 					' 未定
 			End Select
 
-			If File.Exists(gsCommonAppDataPath & strMLDataTmp) Then
-				ClsGetIni = New ClassHandleIniFile
-				ClsGetIni.FileName = gsCommonAppDataPath & strMLDataTmp
-				ClsGetIni.Section = strSectionName
-				InstPath = ClsGetIni.GetString("InstPath")
-				ClsGetIni = Nothing
+			If File.Exists(gsCommonAppDataPath & sIniName) Then
+				clsIniFile = New ClassHandleIniFile
+				clsIniFile.FileName = gsCommonAppDataPath & sIniName
+				clsIniFile.Section = sSection
+				sInstPath = clsIniFile.GetString("InstPath")
+				clsIniFile = Nothing
 			End If
 		End If
 		' When no path is found the function returns no value. VB string comparison treats that as
 		' equal to "".
-		If InstPath <> "" Then GetInstDirIniFile = AddYenMark(InstPath)
+		If sInstPath <> "" Then GetInstDirIniFile = AddYenMark(sInstPath)
 
 		If Err.Number <> 0 Then Err.Clear()
 	End Function
 	'------------------------------------------------------------------
 	Friend Sub ProcUpdate(ByVal bExecStandalone As Boolean)
 		Dim sErr As String
-		Dim P1 As Integer
-		Dim sIniRowT As String
-		Dim sIniRow() As String
+		Dim nLoop As Integer
+		Dim sLine As String
+		Dim sVal() As String
 		'----------------------------------------------------------------
-		Dim N As Integer, M As Integer
+		Dim M As Integer
 		'----------------------------------------------------------------
 		On Error Resume Next
 		'----------------------------------------------------------------
@@ -360,22 +358,22 @@ Module ModuleMain
 		DialogWait.Message2 = ""
 		' Only keys File1 to File100 are read. Gaps are skipped and higher numbers are ignored,
 		' and entries run in numeric order.
-		For P1 = 1 To 100
+		For nLoop = 1 To 100
 			' Key
-			sIniRowT = GetXmlSettingStr(gsXmlPath, "BootstrapFiles", "File" & P1.ToString())
-			If sIniRowT <> "" Then
-				sIniRow = sIniRowT.Split(","c)
-				sIniRow(1) = ToRealPath(sIniRow(1))
+			sLine = GetXmlSettingStr(gsXmlPath, "BootstrapFiles", "File" & nLoop.ToString())
+			If sLine <> "" Then
+				sVal = sLine.Split(","c)
+				sVal(1) = ToRealPath(sVal(1))
 				' Fields past the third are rejoined with commas, so the option text may itself
 				' contain commas.
-				If sIniRow.GetUpperBound(0) > 2 Then
-					For M = 3 To sIniRow.GetUpperBound(0)
-						sIniRow(2) = sIniRow(2) & "," & sIniRow(M)
+				If sVal.GetUpperBound(0) > 2 Then
+					For M = 3 To sVal.GetUpperBound(0)
+						sVal(2) = sVal(2) & "," & sVal(M)
 					Next
 				End If
 				' The option is passed twice. The upper-cased copy is used for matching, and the
 				' original keeps the case of values written by the PUT*SETTING options.
-				sErr = sErr & ProcInstall(sIniRow(0), sIniRow(1), UCase(sIniRow(2)), sIniRow(2))
+				sErr = sErr & ProcInstall(sVal(0), sVal(1), UCase(sVal(2)), sVal(2))
 			End If
 		Next
 		'------------------------------------------------------------------
@@ -395,12 +393,12 @@ Module ModuleMain
 					' literal. Environ row 61 receives "year,version".
 					sSQL = sSQL & "Set SetName='" & gnYear & "," & Replace(GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeVersion"), "'", "''") & "' "
 					sSQL = sSQL & "WHERE ID=61;"
-					Dim ClsDB As New ClassHandleDatabase
-					ClsDB.ConnectionPath = gsTargetPath & "File\LpSet.mdb"
-					ClsDB.ConnectionOpen("")
-					ClsDB.Execute(sSQL)
-					ClsDB.ConnectionClose("")
-					ClsDB.ConnectionDispose()
+					Dim clsDb As New ClassHandleDatabase
+					clsDb.ConnectionPath = gsTargetPath & "File\LpSet.mdb"
+					clsDb.ConnectionOpen("")
+					clsDb.Execute(sSQL)
+					clsDb.ConnectionClose("")
+					clsDb.ConnectionDispose()
 				End If
 
 		End Select
@@ -435,25 +433,25 @@ Module ModuleMain
 
 	' Function実行
 	Private Sub ProcUpdateFunctionAfter(ByRef sErr As String)
-		Dim P1 As Integer
-		Dim sIniRowT As String
-		Dim sIniRow() As String
+		Dim nLoop As Integer
+		Dim sLine As String
+		Dim sVal() As String
 		' ----------------------------------------------------------------
 		' A failing routine adds its name and error to sErr, and the next Function entry runs.
 		On Error Resume Next
-		For P1 = 1 To 100
+		For nLoop = 1 To 100
 			' Key
-			sIniRowT = GetXmlSettingStr(gsXmlPath, "Function", "Function" & P1.ToString)
-			If sIniRowT <> "" Then
-				sIniRow = sIniRowT.Split(","c)
+			sLine = GetXmlSettingStr(gsXmlPath, "Function", "Function" & nLoop.ToString)
+			If sLine <> "" Then
+				sVal = sLine.Split(","c)
 				' Padding to four fields means entries with no argument pass Nothing instead of
 				' failing on the index.
-				ReDim Preserve sIniRow(3)
+				ReDim Preserve sVal(3)
 				' Only entries whose second field is AFTER run, and their third field becomes the
 				' progress text. Unrecognised names are ignored.
-				If UCase(sIniRow(1)) = "AFTER" Then
-					DialogWait.Message2 = sIniRow(2)
-					Select Case sIniRow(0)
+				If UCase(sVal(1)) = "AFTER" Then
+					DialogWait.Message2 = sVal(2)
+					Select Case sVal(0)
 						Case "Update2018CriH3011"
 							Update2018CriH3011()
 						Case "Update2018ValH3011"
@@ -465,7 +463,7 @@ Module ModuleMain
 						Case "Update2018CriH3103"
 							Update2018CriH3103()
 						Case "Update2018CriInsertKB"
-							Update2018CriInsertKB(ThatsNullInt(sIniRow(3)))
+							Update2018CriInsertKB(ThatsNullInt(sVal(3)))
 						Case "Update2018CriH3104"
 							Update2018CriH3104()
 						Case "Update2018ExpH3104A"
@@ -491,7 +489,7 @@ Module ModuleMain
 						Case "Update2019ValR0111"
 							Update2019ValR0111()
 						Case "Update2019CopyCriValR0110"
-							Update2019CopyCriValR0110(ThatsNull(sIniRow(3)))
+							Update2019CopyCriValR0110(ThatsNull(sVal(3)))
 						Case "Update2019CriR0203"
 							Update2019CriR0203()
 						Case "Update2019ValR0203"
@@ -505,7 +503,7 @@ Module ModuleMain
 						Case "Update2020ExpR0210"
 							Update2020ExpR0210()
 						Case "Update2020CopyCriValR0210"
-							Update2020CopyCriValR0210(ThatsNull(sIniRow(3)))
+							Update2020CopyCriValR0210(ThatsNull(sVal(3)))
 						Case "Update2020CriR0211"
 							Update2020CriR0211()
 						Case "Update2020ExpR0211"
@@ -527,7 +525,7 @@ Module ModuleMain
 						Case "Update2021ExpR0307"
 							Update2021ExpR0307()
 						Case "Update2021CopyCriValR0310"
-							Update2021CopyCriValR0310(ThatsNull(sIniRow(3)))
+							Update2021CopyCriValR0310(ThatsNull(sVal(3)))
 						Case "Update2021CriR0311"
 							Update2021CriR0311()
 						Case "Update2021ValR0311"
@@ -543,7 +541,7 @@ Module ModuleMain
 						Case "Update2022LpCoverUser"
 							Update2022LpCoverUser()
 						Case "Update2022CopyCriValR0410"
-							Update2022CopyCriValR0410(ThatsNull(sIniRow(3)))
+							Update2022CopyCriValR0410(ThatsNull(sVal(3)))
 						Case "Update2022CriR0411"
 							Update2022CriR0411()
 						Case "Update2022ValR0411"
@@ -569,7 +567,7 @@ Module ModuleMain
 						Case "Update2022ExpR0504"
 							Update2022ExpR0504()
 						Case "Update2023CopyCriValR0510"
-							Update2023CopyCriValR0510(ThatsNull(sIniRow(3)))
+							Update2023CopyCriValR0510(ThatsNull(sVal(3)))
 						Case "Update2023CriR0511"
 							Update2023CriR0511()
 						Case "Update2023ValR0511"
@@ -603,7 +601,7 @@ Module ModuleMain
 						Case "Update2024ValR0611"
 							Update2024ValR0611()
 						Case "Update2024CopyCriValR0610"
-							Update2024CopyCriValR0610(ThatsNull(sIniRow(3)))
+							Update2024CopyCriValR0610(ThatsNull(sVal(3)))
 						Case "Update2024CriR0701"
 							Update2024CriR0701()
 						Case "Update2024ValR0701"
@@ -631,23 +629,23 @@ Module ModuleMain
 						Case "UpdateGarden3MastaR0509"
 							ModuleFunctionG.UpdateGarden3MastaR0509()
 						Case "UpdateGarden3CriRoumu"
-							ModuleFunctionG.UpdateGarden3CriRoumu(ThatsNull(sIniRow(3)))
+							ModuleFunctionG.UpdateGarden3CriRoumu(ThatsNull(sVal(3)))
 						Case "ResetSetEnvironStartDirectory"
 							ModuleFunctionEtc.ResetSetEnvironStartDirectory()
 						Case "UpdateFileCopy"
-							ModuleFunctionEtc.UpdateFileCopy(ThatsNull(sIniRow(3)))
+							ModuleFunctionEtc.UpdateFileCopy(ThatsNull(sVal(3)))
 						Case "UpdateCriAddTiku"
-							ModuleFunctionEtc.UpdateCriAddTiku(ThatsNull(sIniRow(3)))
+							ModuleFunctionEtc.UpdateCriAddTiku(ThatsNull(sVal(3)))
 						Case "UpdateCriAddTiku2"
-							ModuleFunctionEtc.UpdateCriAddTiku2(ThatsNull(sIniRow(3)))
+							ModuleFunctionEtc.UpdateCriAddTiku2(ThatsNull(sVal(3)))
 						Case "UpdateCriAddKB"
-							ModuleFunctionEtc.UpdateCriAddKB(ThatsNull(sIniRow(3)))
+							ModuleFunctionEtc.UpdateCriAddKB(ThatsNull(sVal(3)))
 						Case "UpdateCriIndUserCodeBug2023"
 							ModuleFunctionEtc.UpdateCriIndUserCodeBug2023()
 						Case "UpdateCover_UtiwakeCorpoNameNull"
 							ModuleFunctionEtc.UpdateCoverUtiwakeCorpoNameNull()
 						Case "UpdateSetInvoice"
-							ModuleFunctionEtc.UpdateSetInvoice(ThatsNull(sIniRow(3)))
+							ModuleFunctionEtc.UpdateSetInvoice(ThatsNull(sVal(3)))
 						Case "UpdateCover_114Meltero"
 							ModuleFunctionEtc.UpdateCover114Meltero()
 						Case "UpdateCover_114Meltero2"
@@ -657,7 +655,7 @@ Module ModuleMain
 						Case "UpdateCover_156MitetixUndo"
 							ModuleFunctionEtc.UpdateCover156MitetixUndo()
 					End Select
-					If Err.Number <> 0 Then sErr = sErr & sIniRow(0) & vbCrLf & "エラー番号=" & Err.Number & vbCrLf & "エラー内容=" & Err.Description & vbCrLf & vbCrLf : Err.Clear()
+					If Err.Number <> 0 Then sErr = sErr & sVal(0) & vbCrLf & "エラー番号=" & Err.Number & vbCrLf & "エラー内容=" & Err.Description & vbCrLf & vbCrLf : Err.Clear()
 				End If
 			End If
 		Next
@@ -666,13 +664,13 @@ Module ModuleMain
 	End Sub
 
 	Private Sub GetIniLineToValue(ByRef sLine As String, ByRef sValue() As String)
-		Dim P1 As Integer
-		Dim sComma As String
-		P1 = InStr(sLine, "=")
+		Dim nPos As Integer
+		Dim sValueList As String
+		nPos = InStr(sLine, "=")
 		' The text after the first "=" is split on commas. For example, "File1=a,b" gives
 		' {"a","b"}. A line without "=" is split whole.
-		sComma = Right(sLine, Len(sLine) - P1)
-		sValue = Split(sComma, ",")
+		sValueList = Right(sLine, Len(sLine) - nPos)
+		sValue = Split(sValueList, ",")
 		' ----------------------------------------------------------------
 	End Sub
 
@@ -681,25 +679,25 @@ Module ModuleMain
 		Dim sErr As String
 		Dim N As Integer
 
-		Dim sName2 As String
+		Dim sOldName As String
 
 		On Error Resume Next
 		' ----------------------------------------------------------------
 		sErr = ""
-		Dim ClsDBNew As New ClassHandleDatabase
-		Dim ClsDBTem As New ClassHandleDatabase
+		Dim clsDbD As New ClassHandleDatabase
+		Dim clsDbS As New ClassHandleDatabase
 		' An entry with an empty name only ensures that the directory exists.
 		If Len(sName) = 0 Then
 			If Directory.Exists(sDir) = False Then
 				MkDir(sDir)
 			End If
 		Else
-			Dim sValue2(0) As String
+			Dim asSubOption(0) As String
 			' 複数テーブル
 			If InStr(sOption, ";") > 0 Then
-				sValue2 = Split(sOption, ";")
-				ReDim Preserve sValue2(3)
-				sOption = sValue2(0)
+				asSubOption = Split(sOption, ";")
+				ReDim Preserve asSubOption(3)
+				sOption = asSubOption(0)
 			End If
 			' ----------------------------------------------------------------
 			Select Case UCase(sOption)
@@ -717,74 +715,74 @@ Module ModuleMain
 					' is then copied from there into the target file with the same name, and
 					' Temp.mdb is removed.
 					FileCopy(gsAppPath & sName, sDir & "Temp.mdb")
-					ClsDBNew.ConnectionPath = sDir & Path.GetFileName(sName)
-					ClsDBNew.ConnectionOpen("")
-					ClsDBTem.ConnectionPath = sDir & "Temp.mdb"
-					ClsDBTem.ConnectionOpen("")
-					CopyTable2(ClsDBTem, ClsDBNew, "OpenChk", "", "")
-					ClsDBNew.ConnectionClose("")
-					ClsDBNew.ConnectionDispose()
-					ClsDBTem.ConnectionClose("")
-					ClsDBTem.ConnectionDispose()
+					clsDbD.ConnectionPath = sDir & Path.GetFileName(sName)
+					clsDbD.ConnectionOpen("")
+					clsDbS.ConnectionPath = sDir & "Temp.mdb"
+					clsDbS.ConnectionOpen("")
+					CopyTable2(clsDbS, clsDbD, "OpenChk", "", "")
+					clsDbD.ConnectionClose("")
+					clsDbD.ConnectionDispose()
+					clsDbS.ConnectionClose("")
+					clsDbS.ConnectionDispose()
 					Kill(sDir & "Temp.mdb")
 				Case "TABLE"
 					' テーブルコピー（バージョンチェックなし）
 					' [Key]TABLE
 					' [Value（Comma区切り）]MEN_CODE
-					DialogWait.Message2 = sValue2(1) & "テーブルを更新中..."
+					DialogWait.Message2 = asSubOption(1) & "テーブルを更新中..."
 					' sName = LpSource.mdb
 					If File.Exists(sDir & "Temp.mdb") Then
 						File.Delete(sDir & "Temp.mdb")
 					End If
 					FileCopy(gsAppPath & sName, sDir & "Temp.mdb")
-					ClsDBNew.ConnectionPath = sDir & Path.GetFileName(sName)
-					ClsDBNew.ConnectionOpen("")
-					ClsDBTem.ConnectionPath = sDir & "Temp.mdb"
-					ClsDBTem.ConnectionOpen("")
-					CopyTable2(ClsDBTem, ClsDBNew, sValue2(1), sValue2(2), sValue2(3))
-					ClsDBNew.ConnectionClose("")
-					ClsDBNew.ConnectionDispose()
-					ClsDBTem.ConnectionClose("")
-					ClsDBTem.ConnectionDispose()
+					clsDbD.ConnectionPath = sDir & Path.GetFileName(sName)
+					clsDbD.ConnectionOpen("")
+					clsDbS.ConnectionPath = sDir & "Temp.mdb"
+					clsDbS.ConnectionOpen("")
+					CopyTable2(clsDbS, clsDbD, asSubOption(1), asSubOption(2), asSubOption(3))
+					clsDbD.ConnectionClose("")
+					clsDbD.ConnectionDispose()
+					clsDbS.ConnectionClose("")
+					clsDbS.ConnectionDispose()
 					Kill(sDir & "Temp.mdb")
 				Case "TABLECOPY"
-					DialogWait.Message2 = sValue2(1) & "テーブルを更新中..."
+					DialogWait.Message2 = asSubOption(1) & "テーブルを更新中..."
 					' Unlike TABLE, this reads straight from LpSource.mdb in the installer folder
 					' into the named target file.
-					ClsDBNew.ConnectionPath = sDir & sName
-					ClsDBNew.ConnectionOpen("")
-					ClsDBTem.ConnectionPath = gsAppPath & "LpSource.mdb"
-					ClsDBTem.ConnectionOpen("")
-					CopyTable2(ClsDBTem, ClsDBNew, sValue2(1), sValue2(2), sValue2(3))
-					ClsDBNew.ConnectionClose("")
-					ClsDBNew.ConnectionDispose()
-					ClsDBTem.ConnectionClose("")
-					ClsDBTem.ConnectionDispose()
+					clsDbD.ConnectionPath = sDir & sName
+					clsDbD.ConnectionOpen("")
+					clsDbS.ConnectionPath = gsAppPath & "LpSource.mdb"
+					clsDbS.ConnectionOpen("")
+					CopyTable2(clsDbS, clsDbD, asSubOption(1), asSubOption(2), asSubOption(3))
+					clsDbD.ConnectionClose("")
+					clsDbD.ConnectionDispose()
+					clsDbS.ConnectionClose("")
+					clsDbS.ConnectionDispose()
 				Case "TABLECOPYVERSION"
-					DialogWait.Message2 = sValue2(1) & "テーブルを更新中..."
-					CopyTableBeforeCheckVersion(sDir & sName, sValue2)
+					DialogWait.Message2 = asSubOption(1) & "テーブルを更新中..."
+					CopyTableBeforeCheckVersion(sDir & sName, asSubOption)
 				Case "BACKUPOLD"
 					'------------------------------------------------------------------
 					' 旧ファイルをバックアップ
 					' [名称].Xxx「[年月日].old」
 					'------------------------------------------------------------------
-					Dim sName3 As String
+					Dim sFileName As String
 					DialogWait.Message2 = "ファイルコピー中..."
-					sName3 = Path.GetFileName(sName)
-					Select Case InStr(sName3, ".")
+					sFileName = Path.GetFileName(sName)
+					Select Case InStr(sFileName, ".")
 						Case Is > 0
 							' The backup name keeps everything before the first dot and appends
 							' gsToday and ".old". For example, "LpSet.mdb" becomes "LpSet" +
 							' yyyyMMddHHmm + ".old". The original file stays in place.
-							sName2 = Left(sName3, InStr(sName3, ".") - 1) & gsToday & ".old"
+							sOldName = Left(sFileName, InStr(sFileName, ".") - 1) & gsToday & ".old"
 						Case Else
-							sName2 = sName3 & gsToday & ".old"
+							sOldName = sFileName & gsToday & ".old"
 					End Select
-					If File.Exists(sDir & sName2) Then
-						Kill(sDir & sName2)
+					If File.Exists(sDir & sOldName) Then
+						Kill(sDir & sOldName)
 					End If
-					If File.Exists(sDir & sName3) Then
-						FileCopy(sDir & sName3, sDir & sName2)
+					If File.Exists(sDir & sFileName) Then
+						FileCopy(sDir & sFileName, sDir & sOldName)
 					End If
 				Case "DELETE"
 					' ファイル削除
@@ -804,50 +802,50 @@ Module ModuleMain
 					ClassHandleNativeMethodsFile.RepairShortCut(sDir & Path.GetFileName(sName))
 				Case "PUTXMLSETTING"
 					If InStr(sOption2, ";") > 0 Then
-						Dim sValue3() As String
-						sValue3 = Split(sOption2, ";")
+						Dim asSubOption2() As String
+						asSubOption2 = Split(sOption2, ";")
 						' Fields past the fourth are rejoined with ";". For example,
 						' "PUTXMLSETTING;Other;Key;a;b" writes the value "a;b" to key Key in
 						' section Other.
-						If sValue3.GetUpperBound(0) > 3 Then
-							Dim sTempPage As String
-							sTempPage = sValue3(3)
-							For N = 4 To sValue3.GetUpperBound(0)
-								sTempPage = sTempPage & ";" & sValue3(N)
+						If asSubOption2.GetUpperBound(0) > 3 Then
+							Dim sValue As String
+							sValue = asSubOption2(3)
+							For N = 4 To asSubOption2.GetUpperBound(0)
+								sValue = sValue & ";" & asSubOption2(N)
 							Next
-							sValue3(3) = sTempPage
+							asSubOption2(3) = sValue
 						End If
-						ReDim Preserve sValue3(3)
+						ReDim Preserve asSubOption2(3)
 						' This variant always writes LandSetting.xml in the target root, while
 						' PUTXMLSETTING2 writes to the file named by the entry.
-						PutXmlSetting(gsTargetPath & "LandSetting.xml", sValue3(1), sValue3(2), sValue3(3))
+						PutXmlSetting(gsTargetPath & "LandSetting.xml", asSubOption2(1), asSubOption2(2), asSubOption2(3))
 					End If
 				Case "PUTXMLSETTING2"
 					If InStr(sOption2, ";") > 0 Then
-						Dim sValue3() As String
-						sValue3 = Split(sOption2, ";")
-						If sValue3.GetUpperBound(0) > 3 Then
-							Dim sTempPage As String
-							sTempPage = sValue3(3)
-							For N = 4 To sValue3.GetUpperBound(0)
-								sTempPage = sTempPage & ";" & sValue3(N)
+						Dim asSubOption2() As String
+						asSubOption2 = Split(sOption2, ";")
+						If asSubOption2.GetUpperBound(0) > 3 Then
+							Dim sValue As String
+							sValue = asSubOption2(3)
+							For N = 4 To asSubOption2.GetUpperBound(0)
+								sValue = sValue & ";" & asSubOption2(N)
 							Next
-							sValue3(3) = sTempPage
+							asSubOption2(3) = sValue
 						End If
-						ReDim Preserve sValue3(3)
-						PutXmlSetting(sDir & Path.GetFileName(sName), sValue3(1), sValue3(2), sValue3(3))
+						ReDim Preserve asSubOption2(3)
+						PutXmlSetting(sDir & Path.GetFileName(sName), asSubOption2(1), asSubOption2(2), asSubOption2(3))
 					End If
 				Case "PUTINISETTING"
 					If InStr(sOption2, ";") > 0 Then
-						Dim sValue3() As String
-						sValue3 = Split(sOption2, ";")
-						If sValue3.GetUpperBound(0) > 3 Then
-							For N = 4 To sValue3.GetUpperBound(0)
-								sValue3(3) = sValue3(3) & ";" & sValue3(N)
+						Dim asSubOption2() As String
+						asSubOption2 = Split(sOption2, ";")
+						If asSubOption2.GetUpperBound(0) > 3 Then
+							For N = 4 To asSubOption2.GetUpperBound(0)
+								asSubOption2(3) = asSubOption2(3) & ";" & asSubOption2(N)
 							Next
 						End If
-						ReDim Preserve sValue3(3)
-						PutIniSetting(sDir & Path.GetFileName(sName), sValue3(1), sValue3(2), sValue3(3))
+						ReDim Preserve asSubOption2(3)
+						PutIniSetting(sDir & Path.GetFileName(sName), asSubOption2(1), asSubOption2(2), asSubOption2(3))
 					End If
 				Case "RESUMEOLDFILE"
 					'------------------------------------------------------------------
@@ -879,17 +877,17 @@ Module ModuleMain
 								'------------------------------------------------------------------
 								Select Case InStr(sFileName, ".")
 									Case Is > 0
-										sName2 = Left(sFileName, InStr(sFileName, ".") - 1) & gsToday & ".old"
+										sOldName = Left(sFileName, InStr(sFileName, ".") - 1) & gsToday & ".old"
 									Case Else
-										sName2 = sFileName & gsToday & ".old"
+										sOldName = sFileName & gsToday & ".old"
 								End Select
-								If File.Exists(sDir & sName2) Then
-									Kill(sDir & sName2)
+								If File.Exists(sDir & sOldName) Then
+									Kill(sDir & sOldName)
 								End If
 								If File.Exists(sDir & sFileName) Then
 									' Unlike BACKUPOLD, this moves the existing file to the backup
 									' name before the new copy is made.
-									Rename(sDir & sFileName, sDir & sName2)
+									Rename(sDir & sFileName, sDir & sOldName)
 								End If
 							Case "FILECOPY", ""
 							Case "NOTOVERWRITE"
@@ -912,7 +910,7 @@ Module ModuleMain
 									sFileVersion = GetFileVersion(sDir & sFileName)
 									' The installed file is kept when its version is equal to or
 									' newer than the version given as the second ";" field.
-									If GetVersionNumeric(sFileVersion) >= GetVersionNumeric(sValue2(1)) Then
+									If GetVersionNumeric(sFileVersion) >= GetVersionNumeric(asSubOption(1)) Then
 										bExec = False
 									End If
 								End If
@@ -944,7 +942,7 @@ Module ModuleMain
 	End Function
 	'------------------------------------------------------------------
 	Private Sub CopyTableBeforeCheckVersion(ByVal sTargetPath As String, ByRef sOptions() As String)
-		Dim sTMPVerIni As String
+		Dim sSourcePath As String
 		Dim MenCode As Integer
 		Dim NewVerMajor As Integer
 		Dim NewVerMinor As Integer
@@ -954,55 +952,55 @@ Module ModuleMain
 		' sOptions(3)の形式
 		'   テーブル名|ファイル名|メンテナンス番号|メジャー番号|マイナー番号|適用
 
-		Dim dbsTOld As New ClassHandleDatabase
-		Dim dbsTNew As New ClassHandleDatabase
-		Dim sTKara() As String
+		Dim clsSource As New ClassHandleDatabase
+		Dim clsTarget As New ClassHandleDatabase
+		Dim asSubOption() As String
 		' The fourth option field holds "table|file|maintenance number|major|minor|apply". It is
 		' padded to six parts, and the table part replaces the whole field before CopyTable2
 		' receives it.
-		sTKara = Split(sOptions(3), "|")
-		ReDim Preserve sTKara(5)
-		sOptions(3) = sTKara(0)
+		asSubOption = Split(sOptions(3), "|")
+		ReDim Preserve asSubOption(5)
+		sOptions(3) = asSubOption(0)
 
 		' ----------------------------------------------------------------
-		sTMPVerIni = gsAppPath & sTKara(1)
-		MenCode = ThatsNullInt(sTKara(2))
-		NewVerMajor = ThatsNullInt(sTKara(3))
-		NewVerMinor = ThatsNullInt(sTKara(4))
-		Dim checkTekiyo As Boolean = UCase(sTKara(5)) = "TRUE"
+		sSourcePath = gsAppPath & asSubOption(1)
+		MenCode = ThatsNullInt(asSubOption(2))
+		NewVerMajor = ThatsNullInt(asSubOption(3))
+		NewVerMinor = ThatsNullInt(asSubOption(4))
+		Dim bTargetVersionUpdate As Boolean = UCase(asSubOption(5)) = "TRUE"
 
-		If Len(sTMPVerIni) = 0 Or MenCode = 0 Then
+		If Len(sSourcePath) = 0 Or MenCode = 0 Then
 			MsgBox("引数を確認してください")
 		Else
 			' A missing template file skips the entry without any message. A missing target is
 			' also left untouched.
-			If File.Exists(sTMPVerIni) = False Then Exit Sub
+			If File.Exists(sSourcePath) = False Then Exit Sub
 			' テンプレート
-			dbsTOld.ConnectionPath = sTMPVerIni
-			dbsTOld.ConnectionOpen("")
+			clsSource.ConnectionPath = sSourcePath
+			clsSource.ConnectionOpen("")
 			' Target
 			If File.Exists(sTargetPath) Then
-				dbsTNew.ConnectionPath = sTargetPath
-				dbsTNew.ConnectionOpen("")
-				If Not CheckDBVersion(dbsTNew, MenCode, NewVerMajor, NewVerMinor) Then
-					dbsTNew.ConnectionClose("")
-					dbsTNew.ConnectionDispose()
+				clsTarget.ConnectionPath = sTargetPath
+				clsTarget.ConnectionOpen("")
+				If Not CheckDBVersion(clsTarget, MenCode, NewVerMajor, NewVerMinor) Then
+					clsTarget.ConnectionClose("")
+					clsTarget.ConnectionDispose()
 					' A backup is made only when the target fails the version check, and just
 					' before its table is overwritten.
 					MakeBackupFile(sTargetPath, False)
-					dbsTNew.ConnectionPath = sTargetPath
-					dbsTNew.ConnectionOpen("")
-					CopyTable2(dbsTOld, dbsTNew, sOptions(1), sOptions(2), sOptions(3))
+					clsTarget.ConnectionPath = sTargetPath
+					clsTarget.ConnectionOpen("")
+					CopyTable2(clsSource, clsTarget, sOptions(1), sOptions(2), sOptions(3))
 					' テーブルを更新したことによりVersionStringを更新する
-					If checkTekiyo And Err.Number = 0 Then
-						LetDBVersionString(dbsTNew, MenCode & "," & NewVerMajor & "," & NewVerMinor, "")
+					If bTargetVersionUpdate And Err.Number = 0 Then
+						LetDBVersionString(clsTarget, MenCode & "," & NewVerMajor & "," & NewVerMinor, "")
 					End If
 				End If
-				dbsTNew.ConnectionClose("")
-				dbsTNew.ConnectionDispose()
+				clsTarget.ConnectionClose("")
+				clsTarget.ConnectionDispose()
 			End If
-			dbsTOld.ConnectionClose("")
-			dbsTOld.ConnectionDispose()
+			clsSource.ConnectionClose("")
+			clsSource.ConnectionDispose()
 
 			' A failure is handed on to ProcInstall, which lists it with the entry.
 			If Err.Number <> 0 Then
@@ -1016,44 +1014,44 @@ Module ModuleMain
 	'------------------------------------------------------------------
 	' ファイルを戻す
 	Private Sub ResumeOldFile(ByVal sDir As String, ByVal sFileName As String)
-		Dim sTmp As String
-		Dim sOld() As String
+		Dim sBaseName As String
+		Dim asOldFiles() As String
 		Dim P1 As Integer, P2 As Integer
-		Dim sTmpDate As String, sTmpName As String
+		Dim sOldFilePath As String, sBackupFileName As String
 		Dim nTmpDate As Decimal
 		Dim sDatePart As String
 		On Error Resume Next
 		' ----------------------------------------------------------------
-		sTmp = Path.GetFileNameWithoutExtension(sFileName)
+		sBaseName = Path.GetFileNameWithoutExtension(sFileName)
 		' The string comparison picks the backup whose full path sorts highest. With same-length
 		' yyyyMMddHHmm stamps, that is the newest one.
-		sOld = Directory.GetFiles(sDir, sTmp & "*.old")
-		sTmpDate = ""
-		For P1 = 0 To sOld.Length - 1
-			If sTmpDate < sOld(P1) Then
-				sTmpDate = sOld(P1)
+		asOldFiles = Directory.GetFiles(sDir, sBaseName & "*.old")
+		sOldFilePath = ""
+		For P1 = 0 To asOldFiles.Length - 1
+			If sOldFilePath < asOldFiles(P1) Then
+				sOldFilePath = asOldFiles(P1)
 			End If
 		Next
-		If sTmpDate <> "" Then
+		If sOldFilePath <> "" Then
 			' 同じフォルダー内に[日付].oldが存在した場合
-			sDatePart = Path.GetFileName(sTmpDate).Substring(sTmp.Length)
+			sDatePart = Path.GetFileName(sOldFilePath).Substring(sBaseName.Length)
 			sDatePart = sDatePart.Substring(0, sDatePart.Length - 4)
 			nTmpDate = ThatsNullNum(sDatePart)
-			sTmpName = ""
+			sBackupFileName = ""
 			' The current file is saved under the first free name found by counting the stamp
 			' down. For example, a stamp N tries N-1, then N-2, and so on, giving up after 1000
 			' tries.
 			For P2 = 1 To 1000
 				nTmpDate = nTmpDate - 1
-				sTmpName = sTmp & nTmpDate.ToString & ".old"
-				If File.Exists(sDir & sTmpName) = False Then Exit For
+				sBackupFileName = sBaseName & nTmpDate.ToString & ".old"
+				If File.Exists(sDir & sBackupFileName) = False Then Exit For
 			Next
-			If File.Exists(sDir & sTmpName) Then Kill(sDir & sTmpName)
+			If File.Exists(sDir & sBackupFileName) Then Kill(sDir & sBackupFileName)
 			If File.Exists(sDir & sFileName) Then
-				FileCopy(sDir & sFileName, sDir & sTmpName)
+				FileCopy(sDir & sFileName, sDir & sBackupFileName)
 			End If
 			' The chosen backup is copied over the current file and itself remains in place.
-			FileCopy(sTmpDate, sDir & sFileName)
+			FileCopy(sOldFilePath, sDir & sFileName)
 		End If
 		' ----------------------------------------------------------------
 		' A failure is handed on to ProcInstall, which lists it with the entry.
