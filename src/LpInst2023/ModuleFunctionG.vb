@@ -409,7 +409,7 @@ Module ModuleFunctionG
         '・完了したら、バージョンテーブルのコメントに引数の名前を追記する
         '      引数 sValue は　ファイル名|名前|単価の列名
 
-        Dim sUrl = sValue.Split("|"c)(0)      '適用済みの判定に使うファイル名
+        Dim sMarkerFile = sValue.Split("|"c)(0)      '適用済みの判定に使うファイル名
         ' sValue is file|name|column. The file is the applied marker, and the name is recorded in
         ' the Version comment.
         Dim sDefName = sValue.Split("|"c)(1)  '
@@ -423,7 +423,7 @@ Module ModuleFunctionG
 
         ' A marker file already in the target folder means this import has run, so nothing is
         ' changed.
-        If System.IO.File.Exists(gsTargetPath & sUrl) Then
+        If System.IO.File.Exists(gsTargetPath & sMarkerFile) Then
             MsgBox("すでに適用されています。処理を中止します。")
             Exit Sub
         End If
@@ -448,7 +448,7 @@ Module ModuleFunctionG
             dbTrg.ConnectionPath = sPath
             dbTrg.ConnectionOpen()
 
-            Dim sComment As String = CStr(dbTrg.ExecuteScalarString("SELECT Comment FROM Version")) & ","
+            Dim sComment As String = dbTrg.ExecuteScalarString("SELECT Comment FROM Version") & ","
             If sComment.IndexOf("," & sDefName & ",") = -1 Then
                 dbTrg.ConnectionClose()
                 MakeBackupFile(sPath)
@@ -516,7 +516,7 @@ Module ModuleFunctionG
                 LetDBVersionComment(dbTrg, "," & sDefName, True)
 
                 '適用済みの印としてファイルをコピー
-                System.IO.File.Copy(gsAppPath & sUrl, gsTargetPath & sUrl)
+                System.IO.File.Copy(gsAppPath & sMarkerFile, gsTargetPath & sMarkerFile)
             End If
 
             dbTrg.ConnectionClose()

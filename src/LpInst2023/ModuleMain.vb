@@ -179,7 +179,6 @@ Module ModuleMain
                     ' ProcUpdate enables at the end.
                     DialogWait.Hide()
                     DialogWait.ShowDialog()
-                    Dim bRc As Boolean = True
                 End If
             End Using
         Else
@@ -187,7 +186,6 @@ Module ModuleMain
             ' closed right after.
             DialogWait.Show()
             ProcUpdate(True)
-            Dim bRc As Boolean = True
         End If
 
         DialogWait.Close()
@@ -205,8 +203,8 @@ Module ModuleMain
         On Error Resume Next
 
         Dim clsHandleIniFile As ClassHandleIniFile
-        Dim sWork1 As String = ""
-        Dim sWork2 As String = ""
+        Dim sKey As String = ""
+        Dim sValue As String = ""
         Dim sLpInstDir As String = ""
         Dim sIniFileName As String = ""
         Dim sIniSection As String = ""
@@ -221,22 +219,22 @@ Module ModuleMain
                     While EOF(iFile) = False
                         ' Each Input call reads one comma-delimited field, so every record is
                         ' taken as a key and value pair.
-                        Input(iFile, sWork1)
-                        Input(iFile, sWork2)
-                        If sWork1.ToUpper.StartsWith("EXEVERSION") Then
+                        Input(iFile, sKey)
+                        Input(iFile, sValue)
+                        If sKey.ToUpper.StartsWith("EXEVERSION") Then
                             ' If the EXEVERSION value does not start with the year, any path
                             ' already found is dropped and reading stops. For example, with year
                             ' 2023 the value 2022.1 ends the search.
-                            If sWork2.StartsWith(gnYear.ToString()) = False Then
+                            If sValue.StartsWith(gnYear.ToString()) = False Then
                                 sLpInstDir = ""
                                 Exit While
                             End If
                         End If
-                        If sWork1.ToUpper.StartsWith("EXEPATH") Then
+                        If sKey.ToUpper.StartsWith("EXEPATH") Then
                             ' A path is accepted only if its folder exists. A later EXEPATH
                             ' replaces an earlier one.
-                            If Directory.Exists(DeleteYenMark(sWork2)) Then
-                                sLpInstDir = sWork2
+                            If Directory.Exists(DeleteYenMark(sValue)) Then
+                                sLpInstDir = sValue
                             End If
                         End If
                     End While
@@ -349,26 +347,26 @@ Module ModuleMain
         ProcUpdateFunctionAfter(sErr)
 
         '道夢用
-        Dim sFileName As String
+        Dim sNetPath As String
         ' A non-zero ChkServer value enables the network pass.
         If GetXmlSettingInteger(gsXmlPath, "Bootstrap", "ChkServer") Then
-            sFileName = CheckNetwork(gsTargetPath)
-            If sFileName <> "" Then
+            sNetPath = CheckNetwork(gsTargetPath)
+            If sNetPath <> "" Then
                 ' The pass runs only when the network folder is not inside the local target.
-                If sFileName.StartsWith(gsTargetPath) = False Then
+                If sNetPath.StartsWith(gsTargetPath) = False Then
                     gbUpdateServer = True
                     DialogWait.ServerMode = True
-                    Dim sWork As String = gsTargetPath
-                    sFileName = AddYenMark(sFileName)
+                    Dim sClientAppPath As String = gsTargetPath
+                    sNetPath = AddYenMark(sNetPath)
                     ' Drops the last five characters of the folder that holds LpSet.mdb. For
                     ' example, "\\srv\Lp\File\" becomes "\\srv\Lp\".
-                    gsTargetPath = sFileName.Substring(0, sFileName.Length - 5)
+                    gsTargetPath = sNetPath.Substring(0, sNetPath.Length - 5)
                     ' The after-functions run again against the network folder, so each one must
                     ' tolerate being applied once per folder.
                     ProcUpdateFunctionAfter(sErr)
                     ' The local target is restored so the version record and the shortcut below
                     ' use it.
-                    gsTargetPath = sWork
+                    gsTargetPath = sClientAppPath
                     gbUpdateServer = False
                     DialogWait.ServerMode = False
                 End If
@@ -391,12 +389,12 @@ Module ModuleMain
                     sSql = sSql & "Set SetName='" & CStr(gnYear) & "," & Replace(GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeVersion"), "'", "''") & "' "
                     sSql = sSql & "WHERE ID=61;"
 
-                    Dim clsDao As New ClassHandleDatabase
-                    clsDao.ConnectionPath = sLpSetPath
-                    clsDao.ConnectionOpen("")
-                    clsDao.Execute(sSql)
-                    clsDao.ConnectionClose("")
-                    clsDao.ConnectionDispose()
+                    Dim clsDb As New ClassHandleDatabase
+                    clsDb.ConnectionPath = sLpSetPath
+                    clsDb.ConnectionOpen("")
+                    clsDb.Execute(sSql)
+                    clsDb.ConnectionClose("")
+                    clsDb.ConnectionDispose()
                 End If
         End Select
 
@@ -404,9 +402,9 @@ Module ModuleMain
         If Len(GetXmlSettingStr(gsXmlPath, "Bootstrap", "ShortCut")) Then
             DialogWait.Message2 = "ショートカットを作成中..."
             Dim sExePath As String = gsTargetPath & GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeName")
-            Dim sIconPath As String = GetXmlSettingStr(gsXmlPath, "Bootstrap", "ShortCut")
+            Dim sShortcut As String = GetXmlSettingStr(gsXmlPath, "Bootstrap", "ShortCut")
             Dim sExeTitle As String = GetXmlSettingStr(gsXmlPath, "Bootstrap", "ExeTitle")
-            ClassHandleNativeMethodsFile.MakeShortCut(sExePath, sIconPath, sExeTitle)
+            ClassHandleNativeMethodsFile.MakeShortCut(sExePath, sShortcut, sExeTitle)
         End If
 
         If Len(sErr) = 0 Then
@@ -727,9 +725,9 @@ Module ModuleMain
         ' When there is no "=", InStr returns 0 and the whole line is kept. For example, "K=a,b"
         ' gives {"a","b"}.
         Dim nPos As Integer = InStr(sLine, "=")
-        Dim sString As String = VB.Right(sLine, VB.Len(sLine) - nPos)
+        Dim sValueList As String = VB.Right(sLine, VB.Len(sLine) - nPos)
 
-        sValue = Split(sString, ",")
+        sValue = Split(sValueList, ",")
     End Sub
 
     '***********************************************************************************
@@ -754,9 +752,9 @@ Module ModuleMain
             ' An empty name means the rule only creates the directory.
             If Not Directory.Exists(sDir) Then MkDir(sDir)
         Else
-            Dim sExt As String
+            Dim sBackupFile As String
             Dim nDotPos As Integer
-            Dim sOnameYear As String
+            Dim sOldName As String
 
             Dim asSubOption(0) As String
             ' The option splits on ";" into the kind followed by up to three arguments, padded to
@@ -829,19 +827,19 @@ Module ModuleMain
                 Case "BACKUPOLD"
                     DialogWait.Message2 = "ファイルコピー中..."
 
-                    ' sExt holds the file name. The backup is the part before the first dot, then
-                    ' gsToday, then ".old", so "LpSet.mdb" becomes "LpSet" & gsToday & ".old".
-                    sExt = System.IO.Path.GetFileName(sName)
-                    nDotPos = InStr(sExt, ".")
+                    ' The backup is the part before the first dot, then gsToday, then ".old", so
+                    ' "LpSet.mdb" becomes "LpSet" & gsToday & ".old".
+                    sBackupFile = System.IO.Path.GetFileName(sName)
+                    nDotPos = InStr(sBackupFile, ".")
                     If nDotPos > 0 Then
-                        sOnameYear = VB.Left(sExt, nDotPos - 1) & gsToday & ".old"
+                        sOldName = VB.Left(sBackupFile, nDotPos - 1) & gsToday & ".old"
                     Else
-                        sOnameYear = sExt & gsToday & ".old"
+                        sOldName = sBackupFile & gsToday & ".old"
                     End If
                     ' A second run within the same minute overwrites that backup. BACKUPOLD copies
                     ' and keeps the original, while SAVEOLD below renames it away.
-                    If File.Exists(sDir & sOnameYear) Then Kill(sDir & sOnameYear)
-                    If File.Exists(sDir & sExt) Then FileCopy(sDir & sExt, sDir & sOnameYear)
+                    If File.Exists(sDir & sOldName) Then Kill(sDir & sOldName)
+                    If File.Exists(sDir & sBackupFile) Then FileCopy(sDir & sBackupFile, sDir & sOldName)
 
                 Case "DELETE"
                     '旧ファイル削除
@@ -916,12 +914,12 @@ Module ModuleMain
                             Case "SAVEOLD"
                                 nDotPos = InStr(sFileName, ".")
                                 If nDotPos > 0 Then
-                                    sOnameYear = VB.Left(sFileName, nDotPos - 1) & gsToday & ".old"
+                                    sOldName = VB.Left(sFileName, nDotPos - 1) & gsToday & ".old"
                                 Else
-                                    sOnameYear = sFileName & gsToday & ".old"
+                                    sOldName = sFileName & gsToday & ".old"
                                 End If
-                                If File.Exists(sDir & sOnameYear) Then Kill(sDir & sOnameYear)
-                                If File.Exists(sDir & sFileName) Then Rename(sDir & sFileName, sDir & sOnameYear)
+                                If File.Exists(sDir & sOldName) Then Kill(sDir & sOldName)
+                                If File.Exists(sDir & sFileName) Then Rename(sDir & sFileName, sDir & sOldName)
                             Case "NOTOVERWRITE"
                                 ' NOTOVERWRITE keeps an existing file. ISEXISTOVERWRITE replaces
                                 ' only existing files and never adds a new one.
